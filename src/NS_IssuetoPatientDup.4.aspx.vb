@@ -529,7 +529,7 @@ Partial Class NS_IssuetoPatientDup
 
                     TotalQty1 = Convert.ToDouble(dtBatchqty.Sum(Function(x) Convert.ToInt32(x.Item("Qty"))))
                     TotalAmount = Convert.ToDouble(dtBatchamount.Sum(Function(y) Convert.ToDouble(y.Item("Amount"))))
-                    dr("TotalAmount") = Math.Round(TotalAmount, decimalCount)
+                    dr("TotalAmount") = Math.Round(TotalAmount, CInt(decimalCount))
                     RptMedicine.DataSource = ds
                     RptMedicine.DataBind()
 
@@ -786,7 +786,7 @@ Partial Class NS_IssuetoPatientDup
                                     End Select
                                 End If
 
-                                drBatchC("BAmount") = Math.Round(GrossValue + GrossValue1 - CDbl(CType(Data.Items(k3).FindControl("hidADisc"), HtmlInputHidden).Value), decimalCount)
+                                drBatchC("BAmount") = Math.Round(GrossValue + GrossValue1 - CDbl(CType(Data.Items(k3).FindControl("hidADisc"), HtmlInputHidden).Value), CInt(decimalCount))
                                 drBatchC("BMrp") = TryCast(Data.Items(k3).FindControl("hidAActMrp"), HtmlInputHidden).Value
                                 drBatchC("BOrgMrp") = TryCast(Data.Items(k3).FindControl("hidOriginalMrp"), HtmlInputHidden).Value
                                 drBatchC("BStrip") = TryCast(Data.Items(k3).FindControl("hidAStrip"), HtmlInputHidden).Value
@@ -898,7 +898,7 @@ Partial Class NS_IssuetoPatientDup
                         txtnetsales.Value = Val(txtgrosssales.Value) - Val(txtdiscount.Value)
                         txtfinalamt.Value = Val(txtnetsales.Value) + Val(txtsalestax.Value)
                         Dim InsAmount As Double = Val(CType((txtfinalamt.Value), Double) - CType(txtcopayment.Value, Double))
-                        txtcredit.Value = Math.Round(InsAmount, decimalCount)
+                        txtcredit.Value = Math.Round(InsAmount, CInt(decimalCount))
                     End If
 
                     hidEditCess.Value = ""
