@@ -113,6 +113,7 @@ Partial Public Class NS_IssuetoPatientDup
     Protected Sub HdnPatSearch_ServerClick(ByVal sender As Object, ByVal e As EventArgs) Handles HdnPatSearch.ServerClick
         _genFun.RunScript(Me, " $('#divDictionary').hide();", True)
         FillPatientInfo()
+        LoadInpatientInfo()
 
         ' An empty issue number means the outlet has no counter. The error is shown, but the
         ' patient's items are still loaded.

@@ -91,9 +91,11 @@ Partial Public Class NS_IssuetoPatientDup
             ' Expects IpNo and Pt_No in the query string and at least one info row. A missing key
             ' or an empty table throws here or at Rows(0). The catch below logs it, and the
             ' remaining labels are left unset.
-            dtPtinfo = objBLL.GetInPatientInfo(Request.QueryString("IpNo").ToString())
-            Div_Patient_ID.InnerText = Request.QueryString("Pt_No").ToString()
-            divLbl_IpNo.InnerText = Request.QueryString("IpNo").ToString()
+            ' From the menu (MenuFrom=MM) the admission is the one the typed patient number loaded.
+            Dim ipNo As String = If(Request.QueryString("IpNo"), hdnouIpno.Value)
+            dtPtinfo = objBLL.GetInPatientInfo(ipNo)
+            Div_Patient_ID.InnerText = If(Request.QueryString("Pt_No"), hidPatNum.Value)
+            divLbl_IpNo.InnerText = ipNo
             Dim objGen As New GenFunction
             ' The admit date is shown in 12-hour form with an AM/PM marker.
             divLbl_AdmitDate.InnerText = objGen.GetDateString(CDate(dtPtinfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt")

@@ -45,8 +45,10 @@ function LoadDatePicker() {
 
 // An issue opened for viewing: its entry row cannot be used.
 function DisableItems() {
-    $('#footerRow :input').attr('disabled', 'disabled');
-    $('.EditImage').hide();
+    $(function () {
+        $('#footerRow :input').attr('disabled', 'disabled');
+        $('.EditImage').hide();
+    });
 }
 
 function ValidateBreakable() {

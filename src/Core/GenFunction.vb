@@ -30,6 +30,8 @@ Namespace Cylaza.Mediware.CAS.Core
             If addScriptTag Then
                 script = "$(document).ready(function() {   " & script & "});"
             End If
+            ' Scripts registered together run as one block, so each ends its own statement.
+            script &= ";" & Environment.NewLine
             _scriptCount += 1
             ScriptManager.RegisterStartupScript(page, page.GetType(), "GenScript" & _scriptCount, script, True)
         End Sub

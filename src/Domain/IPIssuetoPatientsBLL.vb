@@ -197,13 +197,17 @@ Namespace Cylaza.Mediware.CAS.Domain
                 "WHERE h.ip_no = @p0 AND h.bmc_cancel = 'N' AND (@p2 = 'Y' OR h.ou_code = @p1) ORDER BY h.req_no", ipNo, outletCode, allOutlets)
         End Function
 
-        ''' <summary>One row for each active batch row of the issue, with its medicine, tax and batch stock.</summary>
+        ''' <summary>
+        ''' One row for each active batch row of the issue, with its medicine, tax and batch stock; the
+        ''' medicine's patient and customer tax stand on its first batch row.
+        ''' </summary>
         Public Function GetChildDatas(ByVal reqNo As String, ByVal bmNo As String, ByVal outletCode As String) As DataTable
             Return DataAccess.GetTable("SELECT h.req_no AS bmcslno, d.itc_doctype, d.itc_slno, d.itc_docno, d.it_code AS bdc_drgcode, d.it_code, " &
                 "m.itc_desc, d.pbc_itc_breakable, d.pbn_itn_breakqty, d.bmn_disamt, d.bmn_disper, d.rpn_copaymentper, d.rpn_copayment, " &
                 "d.mcc_stockable, d.mcc_batchrqd, d.bdn_amount, d.bmn_saletax, d.bmn_cess, t.txc_desc AS taxdesc, d.tx_code AS taxcode, " &
                 "d.acttx_code AS acttaxcode, d.txn_salper AS taxper, d.txn_cessper AS cessper, d.bmn_saletax AS taxamount, d.bmn_cess AS cessamount, " &
-                "d.bdn_saletaxch AS patpaytax, d.bdn_saletaxcr AS cuspaytax, h.bmn_cessch AS cessch, h.bmn_cesscr AS cesscr, d.rpc_scheme, " &
+                "CASE WHEN d.bdn_slno = min(d.bdn_slno) OVER (PARTITION BY d.it_code) THEN d.bdn_saletaxch ELSE 0 END AS patpaytax, " &
+                "CASE WHEN d.bdn_slno = min(d.bdn_slno) OVER (PARTITION BY d.it_code) THEN d.bdn_saletaxcr ELSE 0 END AS cuspaytax, h.bmn_cessch AS cessch, h.bmn_cesscr AS cesscr, d.rpc_scheme, " &
                 "d.bdn_qty, d.bdn_loose, d.bdc_refund AS itemrefund, d.itc_batchno, to_char(d.itd_expdate, 'DD/MM/YYYY') AS itd_expdate, " &
                 "s.itn_qty AS actqty, s.itn_loose AS actloose, s.itn_qty AS bdn_qoh, d.itn_mrp, d.itn_originalmrp, d.itn_prate, d.itc_purtype, " &
                 "d.itc_mrptype, d.itn_strip, d.su_code, d.itn_pack, d.tx_code, d.txn_salper, d.txn_cessper, to_char(d.itd_docdt, 'DD/MM/YYYY') AS itd_docdt " &
