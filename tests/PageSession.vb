@@ -58,7 +58,7 @@ Public Class PageSession
         Else
             data(control) = "x"
         End If
-        Send(_path, String.Join("&", data.AllKeys.Select(Function(k) k & "=" & Uri.EscapeDataString(data(k)))))
+        Send(_path, String.Join("&", data.AllKeys.Select(Function(k) k & "=" & WebUtility.UrlEncode(data(k)))))
     End Sub
 
     Private Sub Send(ByVal path As String, ByVal body As String)
@@ -116,6 +116,11 @@ Public Class PageSession
         Return Regex.Matches(Html, "name=""([^""]*\$" & suffix & ")""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
     End Function
 
+    ''' <summary>The value the page rendered in the named input.</summary>
+    Public Function Rendered(ByVal name As String) As String
+        Return Attribute(Regex.Match(Html, "<input([^>]*name=""" & Regex.Escape(name) & """[^>]*)>").Groups(1).Value, "value")
+    End Function
+
     ''' <summary>The text inside the element with this id.</summary>
     Public Function Text(ByVal id As String) As String
         Dim found As Match = Regex.Match(Html, "id=""" & id & """[^>]*>(.*?)</", RegexOptions.Singleline)
@@ -141,27 +146,28 @@ Public Class PageSession
         Post("btnCopayDummy")
     End Sub
 
-    ''' <summary>A quantity typed in the entry row (btndummy), then the row's amounts as DiscountCalculation fills them.</summary>
+    ''' <summary>A quantity typed in the entry row (btndummy), then the batches' discount, tax and cess and the row's totals as DiscountCalculation fills them.</summary>
     Public Sub TypeQuantity(ByVal qty As String, Optional ByVal loose As String = Nothing, Optional ByVal discount As Double = 0)
         Form(Named("TxtQty")) = qty
         If loose IsNot Nothing Then Form(Named("txtLoose")) = loose
         Post("btndummy")
-        Dim total, tax, cess As Double
-        For Each check As String In AllNamed("chksel").Where(Function(n) Form(n) = "on")
-            Dim row As String = check.Substring(0, check.Length - "chksel".Length)
-            total += Val(Form(row & "TxtBAmount"))
-            tax += Val(Form(row & "txtTaxAmount").Replace(",", ""))
-            cess += Val(Form(row & "txtCessAmount").Replace(",", ""))
-        Next
-        For Each check As String In AllNamed("chksel").Where(Function(n) Form(n) = "on")
-            Dim row As String = check.Substring(0, check.Length - "chksel".Length)
+        Dim checkedRows As List(Of String) = AllNamed("chksel").Where(Function(n) Form(n) = "on").Select(Function(n) n.Substring(0, n.Length - "chksel".Length)).ToList()
+        Dim total As Double = checkedRows.Sum(Function(row) Val(Form(row & "TxtBAmount")))
+        Dim tax, cess As Double
+        For Each row As String In checkedRows
             Dim share As Double = If(total > 0, Math.Round(discount * Val(Form(row & "TxtBAmount")) / total, 2), 0)
+            Dim base As Double = Val(Form(row & "TxtBAmount")) - If(Form("hidTaxOnNet") = "Y", share, 0)
+            Dim rowTax As Double = base * Val(Form(row & "hidTxSlaper")) / 100
+            Dim rowCess As Double = If(rowTax > 0, base * Val(Form(row & "hidCessper")) / 100, 0)
             Form(row & "TxtBdisc") = share.ToString(CultureInfo.InvariantCulture)
+            Form(row & "txtTaxAmount") = Math.Round(rowTax, 2).ToString(CultureInfo.InvariantCulture)
+            Form(row & "txtCessAmount") = Math.Round(rowCess, 2).ToString(CultureInfo.InvariantCulture)
+            tax += rowTax : cess += rowCess
         Next
         Form(Named("txtDiscount")) = discount.ToString(CultureInfo.InvariantCulture)
         Form(Named("hidTotalValue")) = total.ToString(CultureInfo.InvariantCulture)
-        Form(Named("hidTaxAmount")) = tax.ToString(CultureInfo.InvariantCulture)
-        Form(Named("hidCessAmount")) = cess.ToString(CultureInfo.InvariantCulture)
+        Form(Named("hidTaxAmount")) = Math.Round(tax, 2).ToString(CultureInfo.InvariantCulture)
+        Form(Named("hidCessAmount")) = Math.Round(cess, 2).ToString(CultureInfo.InvariantCulture)
     End Sub
 
     ''' <summary>Picks a medicine, types its quantity and adds the row.</summary>
