@@ -30,7 +30,7 @@ INSERT INTO customer VALUES ('CU1', 'Star Health Insurance');
 INSERT INTO scheme VALUES ('SC1', 'Gold Scheme', 'DA1', 'DC1');
 INSERT INTO insurance VALUES ('INS001', 'IP000002', 'Star Health', 'CU1', 'SC1', 'N', 10, 5000);
 -- M001 by number (N), M002 by box (B), M003 by pack of strips (P), M004 breakable into 10 loose units,
--- M005 only expired stock, M006 a zero rate, M007 no stock.
+-- M005 only expired stock, M006 a zero rate, M007 no stock; M008 and M009 as M001 and M004, for trying saves on.
 INSERT INTO medicine VALUES
     ('M001', 'Paracetamol 500 Tablet', 'Y', 'Y', 'N', 0, 50, 50),
     ('M002', 'Amoxicillin 250 Capsule', 'Y', 'Y', 'N', 0, 50, 50),
@@ -38,8 +38,10 @@ INSERT INTO medicine VALUES
     ('M004', 'Multivitamin Strip', 'Y', 'Y', 'Y', 10, 50, 50),
     ('M005', 'Old Cough Syrup', 'Y', 'Y', 'N', 0, 50, 50),
     ('M006', 'Sample Gel', 'Y', 'Y', 'N', 0, 50, 50),
-    ('M007', 'Vitamin D3 Drops', 'Y', 'Y', 'N', 0, 50, 50);
-INSERT INTO scheme_medicine VALUES ('SC1', 'M001', 'Y', 10, 5), ('SC1', 'M002', 'N', 0, NULL);
+    ('M007', 'Vitamin D3 Drops', 'Y', 'Y', 'N', 0, 50, 50),
+    ('M008', 'Ibuprofen 400 Tablet', 'Y', 'Y', 'N', 0, 50, 50),
+    ('M009', 'Calcium Strip', 'Y', 'Y', 'Y', 10, 50, 50);
+INSERT INTO scheme_medicine VALUES ('SC1', 'M001', 'Y', 10, 5), ('SC1', 'M002', 'N', 0, NULL), ('SC1', 'M008', 'Y', 10, 0);
 INSERT INTO stock VALUES
     ('OU1', 'M001', 'P1', '2027-06-30', 2.00, 1.50, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-01', 'GRN001', 'GRN', '1', 3, 0),
     ('OU1', 'M001', 'P2', '2028-01-31', 2.00, 1.50, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-01', 'GRN001', 'GRN', '2', 4, 0),
@@ -50,4 +52,7 @@ INSERT INTO stock VALUES
     ('OU1', 'M004', 'V2', '2028-02-29', 50.00, 40.00, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-04', 'GRN004', 'GRN', '2', 3, 0),
     ('OU1', 'M005', 'E1', '2025-01-31', 60.00, 45.00, 'N', 'N', 1, 1, 'SU1', 'G12', '2024-06-01', 'GRN000', 'GRN', '1', 10, 0),
     ('OU1', 'M006', 'Z1', '2027-12-31', 0.00, 0.00, 'N', 'N', 1, 1, 'SU1', 'G5', '2026-11-05', 'GRN005', 'GRN', '1', 5, 0),
+    ('OU1', 'M008', 'I1', '2027-05-31', 3.00, 2.00, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-07', 'GRN007', 'GRN', '1', 3, 0),
+    ('OU1', 'M008', 'I2', '2028-05-31', 3.00, 2.00, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-07', 'GRN007', 'GRN', '2', 20, 0),
+    ('OU1', 'M009', 'K1', '2027-11-30', 40.00, 30.00, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-08', 'GRN008', 'GRN', '1', 5, 2),
     ('OU2', 'M001', 'P3', '2027-10-31', 2.00, 1.50, 'N', 'N', 1, 1, 'SU1', 'G12', '2026-11-06', 'GRN006', 'GRN', '1', 20, 0);

@@ -472,7 +472,8 @@ Partial Public Class NS_IssuetoPatientDup
                             FillPatientInfo()
                         End If
                     Else
-                        _genFun.RunScript(Me, "ShowError('Info','Nothing to save. ')")
+                        ' What stopped the save (the discount limit, the save's own failure) is shown in place of the general text.
+                        _genFun.RunScript(Me, "ShowError('Info','" & If(ISSSaveReturn = "", "Nothing to save. ", HttpUtility.JavaScriptStringEncode(ISSSaveReturn)) & "')")
                     End If
 
                 End If

@@ -32,10 +32,11 @@ Public Class PageSession
         Post("SignInButton")
     End Sub
 
-    Public Shared Function Ward(ByVal patient As Integer, Optional ByVal outlet As String = "OU1", Optional ByVal user As String = "NURSE1") As PageSession
+    Public Shared Function Ward(ByVal patient As Integer, Optional ByVal outlet As String = "OU1", Optional ByVal user As String = "NURSE1",
+                                Optional ByVal query As String = "") As PageSession
         Dim admission As DataRow = SiteTable("SELECT pt_no, to_char(admitdate, 'DD/MM/YYYY') AS admitted, do_code FROM admission WHERE ip_no = @p0",
                                              "IP00000" & patient).Rows(0)
-        Return New PageSession(String.Format(WardPage, admission("pt_no"), "IP00000" & patient, admission("admitted"), admission("do_code")), outlet, user)
+        Return New PageSession(String.Format(WardPage, admission("pt_no"), "IP00000" & patient, admission("admitted"), admission("do_code")) & query, outlet, user)
     End Function
 
     Public ReadOnly Property Path As String
@@ -181,6 +182,23 @@ Public Class PageSession
     Public Sub Save()
         Post("btDeleteBillDetl", True)
     End Sub
+
+    ''' <summary>Saves the issue of the medicines (code, quantity, …) and gives its issue number.</summary>
+    Public Function SaveIssue(ByVal ParamArray medicines() As String) As String
+        For i As Integer = 0 To medicines.Length - 1 Step 2
+            AddMedicine(medicines(i), medicines(i + 1))
+        Next
+        Dim issueNo As String = Text("Div_Issue_Number")
+        Save()
+        Assert.Contains("ShowError('Info','Data saved successfully. ')", Html)
+        Return issueNo
+    End Function
+
+    ''' <summary>A batch's stock at OU1 as whole and loose units.</summary>
+    Public Shared Function Stock(ByVal itCode As String, ByVal batch As String) As Decimal()
+        Dim row As DataRow = SiteTable("SELECT itn_qty, itn_loose FROM stock WHERE ou_code = 'OU1' AND it_code = @p0 AND itc_batchno = @p1", itCode, batch).Rows(0)
+        Return {CDec(row("itn_qty")), CDec(row("itn_loose"))}
+    End Function
 
     Public Shared Function SiteTable(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
         Using connection As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("Site").ConnectionString)
