@@ -200,27 +200,26 @@ Public Class PageSession
         Return {CDec(row("itn_qty")), CDec(row("itn_loose"))}
     End Function
 
+    Private Shared Function SiteCommand(ByVal connection As NpgsqlConnection, ByVal sql As String, ByVal values() As Object) As NpgsqlCommand
+        connection.Open()
+        Dim command As New NpgsqlCommand(sql, connection)
+        For i As Integer = 0 To values.Length - 1
+            command.Parameters.AddWithValue("p" & i, values(i))
+        Next
+        Return command
+    End Function
+
     Public Shared Function SiteTable(ByVal sql As String, ByVal ParamArray values() As Object) As DataTable
         Using connection As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("Site").ConnectionString)
-            connection.Open()
-            Dim command As New NpgsqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("p" & i, values(i))
-            Next
             Dim table As New DataTable
-            table.Load(command.ExecuteReader())
+            table.Load(SiteCommand(connection, sql, values).ExecuteReader())
             Return table
         End Using
     End Function
 
     Public Shared Sub SiteExecute(ByVal sql As String, ByVal ParamArray values() As Object)
         Using connection As New NpgsqlConnection(ConfigurationManager.ConnectionStrings("Site").ConnectionString)
-            connection.Open()
-            Dim command As New NpgsqlCommand(sql, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("p" & i, values(i))
-            Next
-            command.ExecuteNonQuery()
+            SiteCommand(connection, sql, values).ExecuteNonQuery()
         End Using
     End Sub
 

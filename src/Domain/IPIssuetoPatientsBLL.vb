@@ -58,8 +58,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function SaveIssueToPatient(ByVal header As IPIssuetoPatientsDto, ByVal rows As List(Of IPIssuetoPatientsDto),
                                            ByVal crLimitPtNo As String, ByVal decimals As Integer) As String
-            Try
-                Using db As New DataAccess(True)
+            Return InTransaction(
+                Function(db)
                     Dim reqNo As Integer = CInt(db.Scalar("INSERT INTO issue_header (bm_no, ou_code, pc_cntrcode, ip_no, pt_no, hoc_ptname, bmd_date, do_code, " &
                         "bd_code, bmc_surgery, sr_code, da_code, dc_code, bmc_issuedperson, ins_slno, cu_code, sc_code, bmn_gramt, bmn_disamt, bmn_disper, " &
                         "bmn_netamt, bmn_credit, rpn_ptpayable, rpn_finalptpayable, rpn_totcopayment, bmn_saletaxch, bmn_saletaxcr, bmn_cessch, bmn_cesscr, " &
@@ -92,9 +92,18 @@ Namespace Cylaza.Mediware.CAS.Domain
                     If crLimitPtNo <> "" Then
                         db.Execute("UPDATE disc_limit SET used_amt = used_amt + @p1 WHERE ptc_crlimitptno = @p0", crLimitPtNo, header.BMN_DISAMT)
                     End If
-                    db.Commit()
+                    Return "True"
+                End Function)
+        End Function
+
+        ''' <summary>Runs the writes in one transaction, committed when they answer "True"; a failure answers its message.</summary>
+        Private Shared Function InTransaction(ByVal writes As Func(Of DataAccess, String)) As String
+            Try
+                Using db As New DataAccess(True)
+                    Dim result As String = writes(db)
+                    If result = "True" Then db.Commit()
+                    Return result
                 End Using
-                Return "True"
             Catch ex As Exception
                 Return ex.Message
             End Try
@@ -146,20 +155,16 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' <summary>Cancels a whole issue: "True", or "Refund" for a refunded issue.</summary>
         Public Function DeleteIssueToPatient(ByVal reqNo As String, ByVal bmNo As String, ByVal outletCode As String, ByVal userCode As String,
                                              ByVal crLimitPtNo As String, ByVal reason As String) As String
-            Try
-                Using db As New DataAccess(True)
+            Return InTransaction(
+                Function(db)
                     If IssueRefunded(db, CInt(reqNo)) Then Return "Refund"
                     CancelRows(db, CInt(reqNo), "", crLimitPtNo)
                     If db.Execute("UPDATE issue_header SET bmc_cancel = 'Y', bmc_canreason = @p3, bmc_canuser = @p4, bmd_candate = now() " &
                                   "WHERE req_no = @p0 AND bm_no = @p1 AND ou_code = @p2 AND bmc_cancel = 'N'", CInt(reqNo), bmNo, outletCode, reason, userCode) = 0 Then
                         Return "No such issue"
                     End If
-                    db.Commit()
-                End Using
-                Return "True"
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+                    Return "True"
+                End Function)
         End Function
 
         ''' <summary>
@@ -168,8 +173,8 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Public Function UpdateIssueToPatient(ByVal removedRows As List(Of IPIssuetoPatientsDto), ByVal reqNo As String, ByVal bmNo As String,
                                              ByVal outletCode As String, ByVal userCode As String, ByVal crLimitPtNo As String) As String
-            Try
-                Using db As New DataAccess(True)
+            Return InTransaction(
+                Function(db)
                     If IssueRefunded(db, CInt(reqNo)) Then Return "Refund"
                     For Each row As IPIssuetoPatientsDto In removedRows
                         If CInt(db.Scalar("SELECT count(*) FROM issue_detail WHERE req_no = @p0 AND it_code = @p1 AND bdc_refund = 'Y'", CInt(reqNo), row.IT_CODE)) > 0 Then
@@ -177,12 +182,8 @@ Namespace Cylaza.Mediware.CAS.Domain
                         End If
                         CancelRows(db, CInt(reqNo), row.IT_CODE, crLimitPtNo)
                     Next
-                    db.Commit()
-                End Using
-                Return "True"
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+                    Return "True"
+                End Function)
         End Function
 
         ''' <summary>The admission's issues that are not cancelled, of this outlet or (allOutlets "Y") of all.</summary>
