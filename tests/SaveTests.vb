@@ -35,6 +35,22 @@ Public Class SaveTests
     End Sub
 
     <Fact>
+    Public Sub Job10_TheLookupsGiveTheCodesTheSaveReads()
+        Dim page As PageSession = PageSession.Ward(1)
+        Dim answers As New Dictionary(Of String, String) From {
+            {"doc&term=sara", "[{""code"":""D02"",""label"":""Dr. Sara Thomas""}]"},
+            {"disauth&term=director", "[{""code"":""DA1"",""label"":""Medical Director""}]"},
+            {"discateg&term=staff", "[{""code"":""DC1"",""label"":""Staff""}]"},
+            {"surgery&term=knee", "[{""code"":""S02"",""label"":""Knee Replacement""}]"},
+            {"tax&term=18", "[{""code"":""G18"",""label"":""GST 18%"",""taxper"":18.00,""cessper"":0.00}]"},
+            {"med&term=paracetamol", "[{""code"":""M001"",""label"":""Paracetamol 500 Tablet"",""stockable"":""Y"",""batchrqd"":""Y"",""breakable"":""N"",""breakqty"":0,""qoh"":7.00,""amount"":2.00}]"}}
+        For Each answer In answers
+            page.Open("/src/Lookup.ashx?kind=" & answer.Key)
+            Assert.Equal(answer.Value, page.Html)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Job10_EachCheckStopsTheSaveWithItsMessage()
         Dim before As Long = IssueCount()
         Dim page As PageSession = PageSession.Ward(1)
