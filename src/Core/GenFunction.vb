@@ -32,8 +32,7 @@ Namespace Cylaza.Mediware.CAS.Core
             End If
             ' Scripts registered together run as one block, so each ends its own statement.
             script &= ";" & Environment.NewLine
-            _scriptCount += 1
-            ScriptManager.RegisterStartupScript(page, page.GetType(), "GenScript" & _scriptCount, script, True)
+            ScriptManager.RegisterStartupScript(page, page.GetType(), "GenScript" & Threading.Interlocked.Increment(_scriptCount), script, True)
         End Sub
 
         Public Sub AddToLogFile(ByVal text As String, ByVal ex As Exception, ByVal source As String, ByVal extra As String)
