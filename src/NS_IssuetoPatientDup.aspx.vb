@@ -88,10 +88,9 @@ Partial Public Class NS_IssuetoPatientDup
         Try
             Dim objBLL As InPatientBLL = New InPatientBLL()
             Dim dtPtinfo As New DataTable
-            ' Expects IpNo and Pt_No in the query string and at least one info row. A missing key
-            ' or an empty table throws here or at Rows(0). The catch below logs it, and the
-            ' remaining labels are left unset.
-            ' From the menu (MenuFrom=MM) the admission is the one the typed patient number loaded.
+            ' Expects IpNo and Pt_No in the query string (from the menu, the admission and patient the
+            ' typed number loaded) and at least one info row. An empty table throws at Rows(0). The
+            ' catch below logs it, and the remaining labels are left unset.
             Dim ipNo As String = If(Request.QueryString("IpNo"), hdnouIpno.Value)
             dtPtinfo = objBLL.GetInPatientInfo(ipNo)
             Div_Patient_ID.InnerText = If(Request.QueryString("Pt_No"), hidPatNum.Value)
