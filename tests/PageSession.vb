@@ -54,7 +54,7 @@ Public Class PageSession
         Dim data As New NameValueCollection(Form)
         If isEvent Then
             data("__EVENTTARGET") = control
-        ElseIf control.EndsWith("$imgDelete") OrElse control.EndsWith("$imgView") OrElse control.EndsWith("$ImgDelete") OrElse control.EndsWith("$imgEdit") Then
+        ElseIf Rendered(control, "type") = "image" Then
             data(control & ".x") = "1" : data(control & ".y") = "1"
         Else
             data(control) = "x"
@@ -117,9 +117,9 @@ Public Class PageSession
         Return Regex.Matches(Html, "name=""([^""]*\$" & suffix & ")""").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
     End Function
 
-    ''' <summary>The value the page rendered in the named input.</summary>
-    Public Function Rendered(ByVal name As String) As String
-        Return Attribute(Regex.Match(Html, "<input([^>]*name=""" & Regex.Escape(name) & """[^>]*)>").Groups(1).Value, "value")
+    ''' <summary>The value (or another attribute) the page rendered in the named input.</summary>
+    Public Function Rendered(ByVal name As String, Optional ByVal attributeName As String = "value") As String
+        Return Attribute(Regex.Match(Html, "<input([^>]*name=""" & Regex.Escape(name) & """[^>]*)>").Groups(1).Value, attributeName)
     End Function
 
     ''' <summary>The text inside the element with this id.</summary>
