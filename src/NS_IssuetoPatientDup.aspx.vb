@@ -88,12 +88,12 @@ Partial Public Class NS_IssuetoPatientDup
         Try
             Dim objBLL As InPatientBLL = New InPatientBLL()
             Dim dtPtinfo As New DataTable
-            ' Expects IpNo and Pt_No in the query string (from the menu, the admission and patient the
-            ' typed number loaded) and at least one info row. An empty table throws at Rows(0). The
-            ' catch below logs it, and the remaining labels are left unset.
-            Dim ipNo As String = If(Request.QueryString("IpNo"), hdnouIpno.Value)
+            ' Expects IpNo and Pt_No in the query string (from the menu, the admission FillPatientInfo
+            ' loaded, hidIpNo, and its patient; a refused number leaves it) and at least one info row.
+            ' An empty table throws at Rows(0). The catch below logs it, and the remaining labels are left unset.
+            Dim ipNo As String = If(Request.QueryString("IpNo"), hidIpNo.Value)
             dtPtinfo = objBLL.GetInPatientInfo(ipNo)
-            Div_Patient_ID.InnerText = If(Request.QueryString("Pt_No"), hidPatNum.Value)
+            Div_Patient_ID.InnerText = If(Request.QueryString("Pt_No"), dtPtinfo.Rows(0)("PT_NO"))
             divLbl_IpNo.InnerText = ipNo
             Dim objGen As New GenFunction
             ' The admit date is shown in 12-hour form with an AM/PM marker.

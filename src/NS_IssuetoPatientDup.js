@@ -143,10 +143,13 @@ $(function () {
         $('#hidITCODE').val(item.code);
         $('#btnCopayDummy').click();
     });
+    // A picked tax fills the row's fields that AddRow reads, and prices an entered quantity's batches again.
     lookup('#RptMedicine_txtTaxDesc', 'tax', '#RptMedicine_hidTaxCode', function (item) {
-        $('#RptMedicine_txtTaxPer').val(item.taxper);
-        $('#RptMedicine_txtCessper').val(item.cessper);
+        $('#RptMedicine_txtTaxPer, #RptMedicine_hidTaxPer').val(item.taxper);
+        $('#RptMedicine_txtCessper, #RptMedicine_hidCessper').val(item.cessper);
+        $('#RptMedicine_hidTaxDesc').val(item.label);
         $('#hdntaxChanged').val('Y');
+        if ($('#RptMedicine_TxtQty').val() || $('#RptMedicine_txtLoose').val()) $('#btndummy').click();
     });
     $('#txtPatNo').on('change', function () { $('#HdnPatSearch').click(); });
     $('#RptMedicine_TxtQty, #RptMedicine_txtLoose').on('change', function () { $('#btndummy').click(); });

@@ -91,20 +91,25 @@ Public Class EarlierIssueTests
 
     <Fact>
     Public Sub Job14_RemovingAnItemOfAnEarlierIssueCancelsOnlyThatItem()
-        Dim before As Decimal() = PageSession.Stock("M002", "A1")
-        Dim page As PageSession = PageSession.Ward(1)
-        Dim issueNo As String = page.SaveIssue("M002", "2", "M003", "1")
+        Dim before As Decimal() = PageSession.Stock("M008", "I1")
+        Dim page As PageSession = PageSession.Ward(2)
+        Dim alone As String = page.SaveIssue("M002", "2")
+        Dim issueNo As String = page.SaveIssue("M008", "1", "M002", "2")
         page.Post("BtnView")
         page.Post(page.AllNamed("imgView").Last())
         page.Post(page.AllNamed("ImgDelete")(0))
         Assert.Single(page.AllNamed("hdnRemoved"))
         page.Save()
         Assert.Contains("Data deleted successfully", page.Html)
-        Assert.Equal(before, PageSession.Stock("M002", "A1"))
-        Assert.Equal("N M002:Y M003:N", PageSession.SiteValue("SELECT h.bmc_cancel || ' ' || string_agg(d.it_code || ':' || d.bdc_cancel, ' ' ORDER BY d.it_code) " &
+        Assert.Equal(before, PageSession.Stock("M008", "I1"))
+        Assert.Equal("N M002:N M008:Y", PageSession.SiteValue("SELECT h.bmc_cancel || ' ' || string_agg(d.it_code || ':' || d.bdc_cancel, ' ' ORDER BY d.it_code) " &
                                                              "FROM issue_header h JOIN issue_detail d ON d.req_no = h.req_no WHERE h.bm_no = @p0 GROUP BY h.bmc_cancel", issueNo))
+        ' The stored totals, the credit the removed item took among them, are those of an issue of the remaining item alone.
+        Const Totals As String = "SELECT concat_ws(' ', bmn_gramt, bmn_disamt, bmn_netamt, bmn_credit, rpn_ptpayable, rpn_finalptpayable, rpn_totcopayment, " &
+                                 "bmn_saletaxch, bmn_saletaxcr, bmn_cessch, bmn_cesscr) FROM issue_header WHERE bm_no = @p0"
+        Assert.Equal(PageSession.SiteValue(Totals, alone), PageSession.SiteValue(Totals, issueNo))
 
-        PageSession.SiteExecute("UPDATE issue_detail SET bdc_refund = 'Y' WHERE it_code = 'M003' AND req_no = (SELECT req_no FROM issue_header WHERE bm_no = @p0)", issueNo)
+        PageSession.SiteExecute("UPDATE issue_detail SET bdc_refund = 'Y' WHERE it_code = 'M002' AND req_no = (SELECT req_no FROM issue_header WHERE bm_no = @p0)", issueNo)
         page.Post("BtnView")
         page.Post(page.AllNamed("imgView").Last())
         page.Post(page.AllNamed("ImgDelete")(0))

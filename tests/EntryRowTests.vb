@@ -47,6 +47,46 @@ Public Class EntryRowTests
         Assert.Equal("", page.Form(page.Named("hidMedCode")))
     End Sub
 
+    ''' <summary>Runs the action and waits for the page it posts back to.</summary>
+    Private Shared Sub PostBack(ByVal browser As ChromeDriver, ByVal action As Action)
+        Dim before As IWebElement = browser.FindElement(By.TagName("html"))
+        action()
+        Dim wait As New WebDriverWait(browser, TimeSpan.FromSeconds(20)) With {.Message = "The page did not post back"}
+        wait.IgnoreExceptionTypes(GetType(StaleElementReferenceException))
+        wait.Until(Function(d) d.FindElement(By.TagName("html")).Equals(before) = False)
+    End Sub
+
+    ''' <summary>Types into an emptied look-up box and picks its first entry, whose script posts back.</summary>
+    Private Shared Sub PickFromLookup(ByVal browser As ChromeDriver, ByVal box As String, ByVal typed As String)
+        browser.FindElement(By.Id(box)).Clear()
+        browser.FindElement(By.Id(box)).SendKeys(typed)
+        Dim entry As IWebElement = New WebDriverWait(browser, TimeSpan.FromSeconds(10)).Until(Function(d) d.FindElements(By.CssSelector(".ui-menu-item")).FirstOrDefault(Function(e) e.Displayed))
+        PostBack(browser, Sub() entry.Click())
+    End Sub
+
+    <Fact>
+    Public Sub Job3_ATaxPickedInTheBrowserIsCarriedIntoTheBatchesTheRowAndTheSave()
+        Dim options As New ChromeOptions With {.BinaryLocation = "/usr/bin/chromium"}
+        options.AddArguments("--headless", "--no-sandbox", "--disable-gpu", "--disable-dev-shm-usage", "--no-first-run",
+                             "--disable-background-networking", "--disable-component-update", "--disable-sync")
+        Using browser As New ChromeDriver(ChromeDriverService.CreateDefaultService("/usr/bin", "chromedriver"), options)
+            browser.Navigate().GoToUrl(PageSession.Site & String.Format(PageSession.WardPage, "PT000001", "IP000001", "01/12/2026", "D01"))
+            PostBack(browser, Sub() browser.FindElement(By.Id("SignInButton")).Click())
+            PickFromLookup(browser, "RptMedicine_txtMedName", "Cetirizine")
+            PostBack(browser, Sub() browser.FindElement(By.Id("RptMedicine_TxtQty")).SendKeys("3" & Keys.Tab))
+            Assert.Equal("1.62", browser.FindElement(By.Id("RptBatchDet_ctl01_txtTaxAmount")).GetAttribute("value"))
+            PickFromLookup(browser, "RptMedicine_txtTaxDesc", "GST 5")
+            Assert.Equal("0.45", browser.FindElement(By.Id("RptBatchDet_ctl01_txtTaxAmount")).GetAttribute("value"))
+            PostBack(browser, Sub() browser.FindElement(By.Id("RptMedicine_imgAdd")).Click())
+            Assert.Equal({"G5", "GST 5%", "5", "0"}, {"hidTaxCode", "hidTaxDesc", "hidTaxPer", "hidCessper"}.Select(
+                         Function(field) browser.FindElement(By.Id("RptMedicine_ctl01_" & field)).GetAttribute("value")))
+            Dim issueNo As String = browser.FindElement(By.Id("Div_Issue_Number")).Text
+            PostBack(browser, Sub() browser.FindElement(By.Id("btSave")).Click())
+            Assert.Equal("G5 5.00", PageSession.SiteValue("SELECT d.tx_code || ' ' || d.txn_salper FROM issue_detail d " &
+                                                          "JOIN issue_header h ON h.req_no = d.req_no WHERE h.bm_no = @p0", issueNo))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Job4_TheSchemeSetsCopayAndDiscountOnlyForAnInsuredPatient()
         Dim insured As PageSession = PageSession.Ward(2)

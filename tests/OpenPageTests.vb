@@ -79,21 +79,24 @@ Public Class OpenPageTests
     <Fact>
     Public Sub Job2_InvalidDischargedAndOtherOutletPatientsAreStoppedOrAsked()
         Dim page As New PageSession(PageSession.MenuPage)
+        page.Form("txtPatNo") = "2"
+        page.Post("HdnPatSearch", True)
         page.Form("txtPatNo") = "PT999999"
         page.Post("HdnPatSearch", True)
         Assert.Contains("ShowError('Error','Patient is invalid')", page.Html)
+        Assert.Equal({"PT000002", "IP000002"}, {page.Text("Div_Patient_ID"), page.Text("divLbl_IpNo")})
         page.Form("txtPatNo") = "4"
         page.Post("HdnPatSearch", True)
         Assert.Contains("ShowError('Error','Patient is Discharged')", page.Html)
-        Assert.Equal("", page.Form("hidIpNo"))
+        Assert.Equal({"PT000002", "IP000002", "IP000002"}, {page.Text("Div_Patient_ID"), page.Text("divLbl_IpNo"), page.Form("hidIpNo")})
 
         page.Form("txtPatNo") = "3"
         page.Post("HdnPatSearch", True)
         Assert.Contains("OutLetAlert();", page.Html)
-        Assert.Equal("", page.Form("hidIpNo"))
+        Assert.Equal({"PT000002", "IP000002", "IP000002"}, {page.Text("Div_Patient_ID"), page.Text("divLbl_IpNo"), page.Form("hidIpNo")})
         page.Form("hdnOutletContinue") = "Y"
         page.Post("HdnPatSearch", True)
-        Assert.Equal("IP000003", page.Form("hidIpNo"))
+        Assert.Equal({"PT000003", "IP000003", "IP000003"}, {page.Text("Div_Patient_ID"), page.Text("divLbl_IpNo"), page.Form("hidIpNo")})
         Assert.Equal("N", page.Form("hdnOutletContinue"))
     End Sub
 

@@ -13,7 +13,7 @@ Public Class PageSession
 
     Public Const WardPage As String = "/src/NS_IssuetoPatientDup.aspx?Pt_No={0}&IpNo={1}&AdmitDate={2}&DoCode={3}"
     Public Const MenuPage As String = "/src/NS_IssuetoPatientDup.aspx?MenuFrom=MM"
-    Private Shared ReadOnly Site As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
+    Public Shared ReadOnly Site As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080")
     Private ReadOnly _cookies As New CookieContainer
     Private _path As String
 
