@@ -155,11 +155,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' co-pay share of it, else tax and cess go to the credit, or to the uninsured patient.
         ''' </summary>
         Private Sub SetTotalsOfActiveItems(ByVal db As DataAccess, ByVal reqNo As Integer)
-            db.Execute("WITH item AS (SELECT h.insured, sum(d.bdn_amount) AS net, sum(d.bmn_disamt) AS disc, sum(d.bmn_saletax) AS tax, " &
+            db.Execute("WITH head AS (SELECT coalesce(ins_slno, '') || coalesce(sc_code, '') <> '' AS insured FROM issue_header WHERE req_no = @p0), " &
+                "item AS (SELECT h.insured, sum(d.bdn_amount) AS net, sum(d.bmn_disamt) AS disc, sum(d.bmn_saletax) AS tax, " &
                 "sum(d.bmn_cess) AS cess, max(d.bdn_saletaxch) AS taxch, max(d.bdn_saletaxcr) AS taxcr, " &
                 "max(d.bdn_saletaxch) + max(d.bdn_saletaxcr) > 0 AS split, CASE WHEN h.insured THEN max(d.rpn_copayment) ELSE 0 END AS copay, " &
-                "h.insured AND max(d.rpc_scheme) = 'Y' AS covered, max(d.rpn_copaymentper) AS coper FROM issue_detail d " &
-                "JOIN (SELECT req_no, coalesce(ins_slno, '') || coalesce(sc_code, '') <> '' AS insured FROM issue_header) h ON h.req_no = d.req_no " &
+                "h.insured AND max(d.rpc_scheme) = 'Y' AS covered, max(d.rpn_copaymentper) AS coper FROM issue_detail d, head h " &
                 "WHERE d.req_no = @p0 AND d.bdc_cancel = 'N' GROUP BY d.it_code, h.insured), " &
                 "share AS (SELECT *, CASE WHEN split THEN round(cess * CASE WHEN covered THEN coper / 100 ELSE 1 END, 2) ELSE 0 END AS cessch, " &
                 "CASE WHEN covered THEN 0 ELSE net + copay END AS nonins FROM item), " &
