@@ -55,6 +55,7 @@ Partial Public Class NS_IssuetoPatientDup
                     hidScheme.Value = "N"
                     hidCoparPer.Value = "0.00"
                     CType(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("hidFootScheme"), HtmlInputHidden).Value = hidScheme.Value
+                    CType(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("txtCoper"), HtmlInputText).Value = hidCoparPer.Value
                 End If
 
             Else

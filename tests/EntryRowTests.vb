@@ -125,6 +125,9 @@ Public Class EntryRowTests
         Assert.Equal({"9.9", "0", "0.99", "0.99"}, {page.Form("txtgrosssales"), page.Form("txtnoninsured"), page.Form("txtcopayment"), page.Form("txtpatpayable")})
         Assert.Equal(8.91, Val(page.Form("txtcredit")), 2)
         Assert.Equal({"0.12", "1.07"}, {page.Form("PatPayTax"), page.Form("CusPayTax")})
+        page.AddMedicine("M003", "3")
+        Assert.Equal({"18.9", "9", "9.99"}, {page.Form("txtgrosssales"), page.Form("txtnoninsured"), page.Form("txtpatpayable")})
+        Assert.Equal(8.91, Val(page.Form("txtcredit")), 2)
     End Sub
 
     <Fact>
