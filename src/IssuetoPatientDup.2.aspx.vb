@@ -119,8 +119,8 @@ Partial Public Class NS_IssuetoPatientDup
 
             Dim dv As DataView = New DataView(dtIssue)
             ' An item whose batch rows differ in any listed column gives several distinct rows.
-            ' Only the first match is used below, so per-item values such as DiscountPer and
-            ' TotalAmount come from that row.
+            ' Only the first match is used below, so per-item values such as DiscountPer come
+            ' from that row.
             Dim distinctDT As DataTable = dv.ToTable(True, "BmcSlno", "ITC_DOCTYPE", "ITC_SLNO", "ITC_DOCNO", "BDC_DRGCODE", "IT_CODE", "ITC_DESC", "PBC_ITC_BREAKABLE", "PBN_ITN_BREAKQTY", "BMN_DISAMT", "BMN_DISPER", "RPN_COPAYMENTPER", "RPN_COPAYMENT", "MCC_STOCKABLE", "MCC_BATCHRQD", "BDN_AMOUNT", "BMN_SALETAX", "BMN_CESS", "TaxDesc", "TaxCode", "ActTaxcode", "TaxPer", "Cessper", "TaxAmount", "CessAmount", "PatPayTax", "CusPayTax", "CessCh", "CessCr")
             ' Distinct keeps first-seen order, so Slno follows the order in which items first
             ' appear in dtIssue. A DBNull IT_CODE fails the DirectCast and ends the load in the
@@ -150,8 +150,8 @@ Partial Public Class NS_IssuetoPatientDup
                     Else
                         row("Scheme") = "N"
                     End If
-                    ' Quantity, loose, discount, tax and cess are summed over all batch rows of
-                    ' the item. The other fields come from one distinct row.
+                    ' Quantity, loose, discount, amount, tax and cess are summed over all batch rows
+                    ' of the item. The other fields come from one distinct row.
                     row("Qty") = dtIssue.Compute("SUM(BDN_QTY)", "IT_CODE='" & dicDistinct("IT_CODE").ToString() & "'")
                     row("Loose") = dtIssue.Compute("SUM(BDN_LOOSE)", "IT_CODE='" & dicDistinct("IT_CODE").ToString() & "'")
                     row("Removed") = 0
@@ -163,7 +163,7 @@ Partial Public Class NS_IssuetoPatientDup
                     row("CopayAmt") = dicDistinct("RPN_COPAYMENT")
                     row("Stockable") = dicDistinct("MCC_STOCKABLE")
                     row("BatchRqd") = dicDistinct("MCC_BATCHRQD")
-                    row("TotalAmount") = dicDistinct("BDN_AMOUNT")
+                    row("TotalAmount") = dtIssue.Compute("SUM(BDN_AMOUNT)", "IT_CODE='" & dicDistinct("IT_CODE").ToString() & "'")
                     row("MedTax") = dtIssue.Compute("SUM(BMN_SALETAX)", "IT_CODE='" & dicDistinct("IT_CODE").ToString() & "'")
                     row("MedCess") = dtIssue.Compute("SUM(BMN_CESS)", "IT_CODE='" & dicDistinct("IT_CODE").ToString() & "'")
                     row("BmcSlno") = dicDistinct("BmcSlno")
@@ -269,9 +269,9 @@ Partial Public Class NS_IssuetoPatientDup
                 Dim ITN_PACK As Double = If(drIssue("ITN_PACK").ToString() = "", 0, Convert.ToDouble(drIssue("ITN_PACK")))
                 If ITN_PACK = 0 Then : ITN_PACK = 1 : End If
 
-                ' ScAmount is assigned only inside this block and is declared outside the loop, so
-                ' a row with a null break quantity adds whatever loose amount is already held in
-                ' it.
+                ' ScAmount is declared outside the loop and reset here, so a row with a null break
+                ' quantity adds no loose amount.
+                ScAmount = 0
                 If Not IsDBNull(drIssue("PBN_ITN_BREAKQTY")) Then
                     Dim BreakQty As Double
                     ' A zero break quantity is treated as 1 for the same reason.
@@ -488,8 +488,9 @@ Partial Public Class NS_IssuetoPatientDup
                 _genFun.RunScript(Me, " $('.DelImage').css('display', 'none');", True)
             End If
         Catch ex As Exception
-            ' Errors are logged and swallowed, so the page can be left partly filled.
+            ' Errors are logged and shown; the page can be left partly filled.
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "');", False)
         End Try
 
 

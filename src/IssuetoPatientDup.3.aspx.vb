@@ -42,7 +42,7 @@ Partial Public Class NS_IssuetoPatientDup
                         CType(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("hidFootScheme"), HtmlInputHidden).Value = dt.Rows(0)("sc_status").ToString()
 
                     End If
-                    Dim disPer As String = FormatNumber(IIf(dt.Rows(0)("SMN_IPDISPER").ToString() <> "", dt.Rows(0)("DISPER").ToString(), "0"), Convert.ToInt32(decimalCount))
+                    Dim disPer As String = FormatNumber(IIf(dt.Rows(0)("SMN_IPDISPER").ToString() <> "", dt.Rows(0)("SMN_IPDISPER").ToString(), "0"), Convert.ToInt32(decimalCount))
                     ' Formatted to decimalCount decimal places, e.g. "12.5" with 2 gives "12.50".
                     ' A blank DISPER is shown as 0.
                     Dim footDisPer As String = FormatNumber(IIf(dt.Rows(0)("DISPER").ToString() <> "", dt.Rows(0)("DISPER").ToString(), "0"), Convert.ToInt32(decimalCount))

@@ -315,8 +315,8 @@ Partial Public Class NS_IssuetoPatientDup
                                     Dim totSaleTx As Double
                                     dtItem = _issuetoPatBll.GetGstItemDetails(issdtoIP.IT_CODE)
 
-                                    igstPer = IIf(IsDBNull(dtItem.Rows(0).Item("ITN_CGSTPER")), "", dtItem.Rows(0).Item("ITN_CGSTPER"))
-                                    isgstPer = IIf(IsDBNull(dtItem.Rows(0).Item("ITN_SGSTPER")), "", dtItem.Rows(0).Item("ITN_SGSTPER"))
+                                    igstPer = IIf(IsDBNull(dtItem.Rows(0).Item("ITN_CGSTPER")), 0, dtItem.Rows(0).Item("ITN_CGSTPER"))
+                                    isgstPer = IIf(IsDBNull(dtItem.Rows(0).Item("ITN_SGSTPER")), 0, dtItem.Rows(0).Item("ITN_SGSTPER"))
                                     If (igstPer <> 0 And isgstPer <> 0) Then
                                         issdtoIP.BMC_cgstPer = (issdtoIP.TXN_SALPER * igstPer) / 100
                                         issdtoIP.BMC_sgstPer = (issdtoIP.TXN_SALPER * isgstPer) / 100
@@ -402,7 +402,7 @@ Partial Public Class NS_IssuetoPatientDup
                             Next
                         End If
                     Next
-                    GrossAmount = lisPatientDto.Sum(Function(v) v.BDN_AMOUNT)
+                    GrossAmount = lisPatientDto.Sum(Function(v) v.BDN_TOTAMOUNT)
                     DiscAmount = lisPatientDto.Sum(Function(v) v.BMN_DISAMT)
                     NetAmount = GrossAmount - DiscAmount
 

@@ -131,7 +131,7 @@ Partial Public Class NS_IssuetoPatientDup
                         End If
                     End If
                     _genFun.RunScript(Me, "$('#RptMedicine_imgAdd').removeAttr('disabled','disabled');", True)
-                    _genFun.RunScript(Me, "$('RptMedicine_txtMedName').focus();", True)
+                    _genFun.RunScript(Me, "$('#RptMedicine_txtMedName').focus();", True)
                 Else
                     Div_Patient_ID.InnerText = PtNo1
                     dtPatData = bllPatient.GetPatientById(PtNo1, "IP", "", "", "")
@@ -199,7 +199,7 @@ Partial Public Class NS_IssuetoPatientDup
                     End If
                     patSex = patSex & dtPatData.Rows(0).Item("PTN_DAYAGE") & "D"
                 End If
-                Div_Patient_Name.InnerHtml = strSearch & "&nbsp;,&nbsp; " & " <span>" & patSex & "</span>"
+                Div_Patient_Name.InnerHtml = Server.HtmlEncode(strSearch) & "&nbsp;,&nbsp; " & " <span>" & patSex & "</span>"
 
             End If
 
@@ -335,10 +335,11 @@ Partial Public Class NS_IssuetoPatientDup
 
 
         Catch ex As Exception
-            ' Every failure in this method is only logged. The user sees no error, and fields set
-            ' before the failure keep their values.
+            ' Every failure in this method is logged and shown to the user. Fields set before the
+            ' failure keep their values.
             Dim _genFun As New GenFunction
             _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','" & System.Web.HttpUtility.JavaScriptStringEncode(ex.Message) & "');", True)
         End Try
 
     End Sub

@@ -472,14 +472,14 @@ Partial Public Class NS_IssuetoPatientDup
                 If hidMhcGst.Value = "V" Or hidMhcGst.Value = "Y" Then
 
                     ' With gstNetTax "Y" the base is the batch's taxable value. Otherwise it is
-                    ' the loose value plus one unit of the rate, independent of BQty.
+                    ' the whole units' amount plus the loose value.
                     If gstNetTax = "Y" Then
                         gsttaxamount = taxablevalueAmount * taxper / 100
                         If gsttaxamount > 0 Then
                             cessAmount = taxablevalueAmount * BatchCessPer / 100
                         End If
                     Else
-                        tsamtCess = LooseTaxableVal + MhcactTAX
+                        tsamtCess = LooseTaxableVal + mhcActAmt
                         gsttaxamount = tsamtCess * taxper / 100
                         If gsttaxamount > 0 Then
                             cessAmount = tsamtCess * BatchCessPer / 100
@@ -521,9 +521,9 @@ Partial Public Class NS_IssuetoPatientDup
             _genFun.RunScript(Me, "focendtxt();", False)
             _genFun.RunScript(Me, "ValidateBreakable();", False)
         Catch ex As Exception
-            ' Errors are only logged. The page returns in whatever state it had reached, with no
-            ' message to the user.
+            ' Errors are logged and shown. The page returns in whatever state it had reached.
             _genFun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , Exception: " + ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "');", False)
         End Try
     End Sub
 #End Region

@@ -527,7 +527,7 @@ Partial Class NS_IssuetoPatientDup
                     Dim dtBatchqty() As DataRow = dvGroupView.ToTable(False, "Qty").Select
                     Dim dtBatchamount() As DataRow = dvGroupView.ToTable(False, "Amount").Select
 
-                    TotalQty1 = Convert.ToDouble(dtBatchqty.Sum(Function(x) Convert.ToInt32(x.Item("Qty"))))
+                    TotalQty1 = Convert.ToDouble(dtBatchqty.Sum(Function(x) Val(x.Item("Qty"))))
                     TotalAmount = Convert.ToDouble(dtBatchamount.Sum(Function(y) Convert.ToDouble(y.Item("Amount"))))
                     dr("TotalAmount") = Math.Round(TotalAmount, CInt(decimalCount))
                     RptMedicine.DataSource = ds
@@ -568,6 +568,7 @@ Partial Class NS_IssuetoPatientDup
                         dr1("Coper") = rowBatch("Coper")
                         dr1("Copayamt") = rowBatch("Copayamt")
                         dr1("TaxAmount") = rowBatch("TaxAmount")
+                        dr1("CessAmount") = rowBatch("CessAmount")
                         dtTaxdel.Rows.Add(dr1)
                     Next
                     dtTaxdel.AcceptChanges()
@@ -590,6 +591,7 @@ Partial Class NS_IssuetoPatientDup
 
                 Catch ex As Exception
                     gnfun.AddToLogFile("Method : " + System.Reflection.MethodBase.GetCurrentMethod().Name + " , " + "Exception: " + ex.Message + " Exception Path : " + HttpContext.Current.Request.RawUrl, ex, "", "")
+                    gnfun.RunScript(Me, "ShowError('Error','" & HttpUtility.JavaScriptStringEncode(ex.Message) & "');", False)
                 End Try
 
 
@@ -738,7 +740,7 @@ Partial Class NS_IssuetoPatientDup
 
                                 drBatchC("BMrpType") = TryCast(Data.Items(k3).FindControl("hidAMrpType"), HtmlInputHidden).Value
 
-                                breakableQty = CDbl(TryCast(RptMedicine.Items(i5).FindControl("hidBreakableQty"), HtmlInputHidden).Value)
+                                breakableQty = Val(TryCast(RptMedicine.Items(i5).FindControl("hidBreakableQty"), HtmlInputHidden).Value)
                                 If breakableQty = 0 Then breakableQty = 1
 
                                 Dim pakageType As String = TryCast(Data.Items(k3).FindControl("hidAMrpType"), HtmlInputHidden).Value

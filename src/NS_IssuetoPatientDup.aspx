@@ -220,7 +220,7 @@
         <ItemTemplate><tr>
             <td><%# Container.DataItem("Slno") %></td><td><%# Container.DataItem("IssueNo") %></td><td><%# Container.DataItem("ReqNo") %></td>
             <td><asp:Label ID="lblBMD_DATE" runat="server" Text='<%# Container.DataItem("RequestDate") %>' /></td>
-            <td><%# Container.DataItem("PatientName") %></td><td><%# Container.DataItem("IpNumber") %></td>
+            <td><%# Server.HtmlEncode(Container.DataItem("PatientName")) %></td><td><%# Container.DataItem("IpNumber") %></td>
             <td><asp:ImageButton ID="imgView" runat="server" ImageUrl="img/view.svg" AlternateText="View" CommandName="ViewEntry"
                     data-req='<%# Container.DataItem("ReqNo") %>' data-imno='<%# Container.DataItem("IssueNo") %>' />
                 <asp:ImageButton ID="imgDelete" runat="server" CssClass="DelImage" ImageUrl="img/delete.svg" AlternateText="Delete" CommandName="DeleteEntry"

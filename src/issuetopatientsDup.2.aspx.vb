@@ -253,7 +253,6 @@ Partial Public Class NS_IssuetoPatientDup
         ElseIf BtnView.Text = "Back" Then
             hidData.Visible = True
 
-            hidRemovedMode.Value = ""
             RptMasterData.Visible = False
             RptMedicine.Visible = True
             RptBatchDet.Visible = True
@@ -264,6 +263,7 @@ Partial Public Class NS_IssuetoPatientDup
                     _genFun.RunScript(Me, " $('.DelImage').css('display', 'none');", True)
                 End If
             End If
+            hidRemovedMode.Value = ""
         End If
 
     End Sub

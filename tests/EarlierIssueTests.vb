@@ -10,6 +10,13 @@ Public Class EarlierIssueTests
         Assert.Contains(">" & first & "<", page.Html)
         Assert.Contains(">" & second & "<", page.Html)
         Assert.Contains(">John Mathew<", page.Html)
+        PageSession.SiteExecute("UPDATE patient SET ptc_ptname = 'John Mathew <Jr>' WHERE pt_no = 'PT000001'")
+        Try
+            page.Post("BtnView") : page.Post("BtnView")
+            Assert.Contains(">John Mathew &lt;Jr&gt;<", page.Html)
+        Finally
+            PageSession.SiteExecute("UPDATE patient SET ptc_ptname = 'John Mathew' WHERE pt_no = 'PT000001'")
+        End Try
         Assert.Empty(page.AllNamed("txtMedName"))
         page.Post("BtnView")
         Assert.Equal("View Previous", page.Rendered("BtnView"))
@@ -40,17 +47,24 @@ Public Class EarlierIssueTests
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M002", "3")
         page.AddMedicine("M003", "2")
+        page.AddMedicine("M001", "5")
         Dim gross As String = page.Form("txtgrosssales")
-        Dim issueNo As String = page.SaveIssue()
-        page.Post("BtnView")
-        page.Post(page.AllNamed("imgView").Last())
-        Assert.Equal(issueNo, page.Text("Div_Issue_Number"))
-        Assert.Equal({"3.00", "2.00"}, page.AllNamed("hdnQty").Select(Function(n) page.Form(n)))
-        Assert.Equal({"A1", "C1"}, {page.Text("RptBatchDet_ctl01_LblBBatchCode"), page.Text("RptBatchDet_ctl02_LblBBatchCode")})
-        Assert.Equal(Val(gross), Val(page.Form("txtgrosssales")), 2)
-        Assert.Equal({"E", "D01", "TEST NURSE"}, {page.Form("hidRemovedMode"), page.Form("HidDocCode"), page.Form("txtIssuedBy")})
-        Assert.Contains("DisableItems();", page.Html)
-        Assert.True(page.IsDisabled("btSave"))
+        Try
+            Dim issueNo As String = page.SaveIssue()
+            page.Post("BtnView")
+            page.Post(page.AllNamed("imgView").Last())
+            Assert.Equal(issueNo, page.Text("Div_Issue_Number"))
+            Assert.Equal({"3.00", "2.00", "5.00"}, page.AllNamed("hdnQty").Select(Function(n) page.Form(n)))
+            ' An item over two batches (M001: 3 + 2) totals both.
+            Assert.Equal({15, 6, 9.9}, page.AllNamed("hidTotalAmount").Select(Function(n) Val(page.Form(n))))
+            Assert.Equal({"A1", "C1"}, {page.Text("RptBatchDet_ctl01_LblBBatchCode"), page.Text("RptBatchDet_ctl02_LblBBatchCode")})
+            Assert.Equal(Val(gross), Val(page.Form("txtgrosssales")), 2)
+            Assert.Equal({"E", "D01", "TEST NURSE"}, {page.Form("hidRemovedMode"), page.Form("HidDocCode"), page.Form("txtIssuedBy")})
+            Assert.Contains("DisableItems();", page.Html)
+            Assert.True(page.IsDisabled("btSave"))
+        Finally
+            PageSession.SiteExecute("UPDATE stock SET itn_qty = CASE itc_batchno WHEN 'P1' THEN 3 ELSE 4 END WHERE ou_code = 'OU1' AND it_code = 'M001'")
+        End Try
     End Sub
 
     <Fact>
@@ -93,8 +107,11 @@ Public Class EarlierIssueTests
     Public Sub Job14_RemovingAnItemOfAnEarlierIssueCancelsOnlyThatItem()
         Dim before As Decimal() = PageSession.Stock("M008", "I1")
         Dim page As PageSession = PageSession.Ward(2)
-        Dim alone As String = page.SaveIssue("M002", "2")
-        Dim issueNo As String = page.SaveIssue("M008", "1", "M002", "2")
+        page.AddMedicine("M002", "2", discount:=2)
+        Dim alone As String = page.SaveIssue()
+        page.AddMedicine("M008", "1")
+        page.AddMedicine("M002", "2", discount:=2)
+        Dim issueNo As String = page.SaveIssue()
         page.Post("BtnView")
         page.Post(page.AllNamed("imgView").Last())
         page.Post(page.AllNamed("ImgDelete")(0))

@@ -15,6 +15,16 @@ Public Class EntryRowTests
         Assert.Equal({5.94, 3.96}, Values(page, "TxtBAmount").Select(Function(v) Math.Round(Val(v), 2)))
         Assert.Equal({"0.713", "0.475"}, {page.Rendered("RptBatchDet$ctl01$txtTaxAmount"), page.Rendered("RptBatchDet$ctl02$txtTaxAmount")})
         Assert.Equal({"0.059", "0.040"}, {page.Rendered("RptBatchDet$ctl01$txtCessAmount"), page.Rendered("RptBatchDet$ctl02$txtCessAmount")})
+
+        ' Tax on the gross amount (not on net) takes each batch's whole amount too.
+        PageSession.SiteExecute("UPDATE hospital SET mhc_taxonnet = 'N'")
+        Try
+            page.TypeQuantity("5")
+            Assert.Equal({"0.713", "0.475"}, {page.Rendered("RptBatchDet$ctl01$txtTaxAmount"), page.Rendered("RptBatchDet$ctl02$txtTaxAmount")})
+            Assert.Equal({"0.059", "0.040"}, {page.Rendered("RptBatchDet$ctl01$txtCessAmount"), page.Rendered("RptBatchDet$ctl02$txtCessAmount")})
+        Finally
+            PageSession.SiteExecute("UPDATE hospital SET mhc_taxonnet = 'Y'")
+        End Try
     End Sub
 
     <Fact>
@@ -163,6 +173,7 @@ Public Class EntryRowTests
         page.Post(page.AllNamed("imgEdit")(0))
         Assert.Equal({"M001", "5", "1"}, {page.Form(page.Named("hidMedCode")), page.Form(page.Named("TxtQty")), page.Form(page.Named("hidFootSlno"))})
         Assert.Equal({"on", "on"}, Values(page, "chksel"))
+        Assert.Equal({"0.06", "0.04"}, {page.Rendered("RptBatchDet$ctl01$txtCessAmount"), page.Rendered("RptBatchDet$ctl02$txtCessAmount")})
         page.TypeQuantity("2")
         page.Post(page.Named("imgAdd"))
         Assert.Equal({"2", "3"}, Values(page, "hdnQty"))

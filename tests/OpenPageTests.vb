@@ -27,6 +27,16 @@ Public Class OpenPageTests
         Assert.Equal("D01", page.Form("HidDocCode"))
         Assert.Equal("Tax", page.Text("lblSales"))
         Assert.Equal("TEST NURSE", page.Form("txtIssuedBy"))
+
+        ' A stored name is shown as its text, and an admission that cannot be loaded says why.
+        PageSession.SiteExecute("UPDATE patient SET ptc_ptname = 'John Mathew <Jr>' WHERE pt_no = 'PT000001'")
+        Try
+            Assert.StartsWith("John Mathew <Jr>", PageSession.Ward(1).Text("Div_Patient_Name"))
+        Finally
+            PageSession.SiteExecute("UPDATE patient SET ptc_ptname = 'John Mathew' WHERE pt_no = 'PT000001'")
+        End Try
+        Dim unknown As New PageSession(String.Format(PageSession.WardPage, "PT999999", "IP999999", "01/12/2026", "D01"))
+        Assert.Contains("ShowError('Error','There is no row at position 0.')", unknown.Html)
     End Sub
 
     <Fact>

@@ -135,6 +135,7 @@ Public Class SaveTests
         within.Save()
         Assert.Contains("ShowError('Info','Data saved successfully. ')", within.Html)
         Assert.Contains("$('#CreditLimtMsg').html('Available discount balance: 80.00')", within.Html)
+        Assert.Equal("150.00 20.00 130.00", PageSession.SiteValue("SELECT concat_ws(' ', bmn_gramt, bmn_disamt, bmn_netamt) FROM issue_header ORDER BY req_no DESC LIMIT 1"))
         PageSession.SiteExecute("UPDATE disc_limit SET used_amt = 0 WHERE ptc_crlimitptno = 'CL001'")
     End Sub
 

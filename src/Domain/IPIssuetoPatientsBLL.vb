@@ -156,19 +156,19 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' </summary>
         Private Sub SetTotalsOfActiveItems(ByVal db As DataAccess, ByVal reqNo As Integer)
             db.Execute("WITH head AS (SELECT coalesce(ins_slno, '') || coalesce(sc_code, '') <> '' AS insured FROM issue_header WHERE req_no = @p0), " &
-                "item AS (SELECT h.insured, sum(d.bdn_amount) AS net, sum(d.bmn_disamt) AS disc, sum(d.bmn_saletax) AS tax, " &
+                "item AS (SELECT h.insured, sum(d.bdn_totamount) AS gross, sum(d.bdn_amount) AS net, sum(d.bmn_disamt) AS disc, sum(d.bmn_saletax) AS tax, " &
                 "sum(d.bmn_cess) AS cess, max(d.bdn_saletaxch) AS taxch, max(d.bdn_saletaxcr) AS taxcr, " &
                 "max(d.bdn_saletaxch) + max(d.bdn_saletaxcr) > 0 AS split, CASE WHEN h.insured THEN max(d.rpn_copayment) ELSE 0 END AS copay, " &
                 "h.insured AND max(d.rpc_scheme) = 'Y' AS covered, max(d.rpn_copaymentper) AS coper FROM issue_detail d, head h " &
                 "WHERE d.req_no = @p0 AND d.bdc_cancel = 'N' GROUP BY d.it_code, h.insured), " &
                 "share AS (SELECT *, CASE WHEN split THEN round(cess * CASE WHEN covered THEN coper / 100 ELSE 1 END, 2) ELSE 0 END AS cessch, " &
                 "CASE WHEN covered THEN 0 ELSE net + copay END AS nonins FROM item), " &
-                "total AS (SELECT coalesce(sum(net), 0) AS net, coalesce(sum(disc), 0) AS disc, coalesce(sum(copay), 0) AS copay, " &
+                "total AS (SELECT coalesce(sum(gross), 0) AS gross, coalesce(sum(net), 0) AS net, coalesce(sum(disc), 0) AS disc, coalesce(sum(copay), 0) AS copay, " &
                 "coalesce(sum(taxch), 0) AS taxch, coalesce(sum(taxcr), 0) AS taxcr, coalesce(sum(cessch), 0) AS cessch, " &
                 "coalesce(sum(CASE WHEN split THEN cess - cessch ELSE 0 END), 0) AS cesscr, coalesce(sum(copay + nonins), 0) AS ptpay, " &
                 "coalesce(sum(copay + nonins + CASE WHEN split THEN taxch + cessch WHEN insured THEN 0 ELSE tax + cess END), 0) AS final, " &
                 "coalesce(sum(CASE WHEN insured THEN net - copay - nonins + CASE WHEN split THEN 0 ELSE tax + cess END ELSE 0 END), 0) AS credit FROM share) " &
-                "UPDATE issue_header h SET bmn_gramt = t.net, bmn_disamt = t.disc, bmn_netamt = t.net - t.disc, rpn_totcopayment = t.copay, " &
+                "UPDATE issue_header h SET bmn_gramt = t.gross, bmn_disamt = t.disc, bmn_netamt = t.net, rpn_totcopayment = t.copay, " &
                 "bmn_saletaxch = t.taxch, bmn_saletaxcr = t.taxcr, bmn_cessch = t.cessch, bmn_cesscr = t.cesscr, rpn_ptpayable = t.ptpay, " &
                 "rpn_finalptpayable = t.final, bmn_credit = t.credit FROM total t WHERE h.req_no = @p0", reqNo)
         End Sub
