@@ -336,7 +336,8 @@ Partial Public Class NS_IssuetoPatientDup
 
         Catch ex As Exception
             ' Every failure in this method is logged and shown to the user. Fields set before the
-            ' failure keep their values.
+            ' failure keep their values. The message waits for the document, so it follows the
+            ' caller's 'Set Counter for Outlet', which the missing issue number also raises.
             Dim _genFun As New GenFunction
             _genFun.AddToLogFile("Method : " & Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             _genFun.RunScript(Me, "ShowError('Error','" & System.Web.HttpUtility.JavaScriptStringEncode(ex.Message) & "');", True)
