@@ -405,8 +405,8 @@ Partial Public Class NS_IssuetoPatientDup
                     DirectCast(RptBatchDet.Items(i).FindControl("TxtBLoose"), HtmlInputText).Value = BLoose
                 End If
                 Dim MhcActualRate As Double = 0.0
-                Dim MhcactTAX As Double
-                MhcactTAX = Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("LblBMrp"), Label).Text)
+                Dim BatchMrp As Double
+                BatchMrp = Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("LblBMrp"), Label).Text)
                 ' The rate per loose unit depends on the MRP type. "N" divides by the breakable
                 ' qty, "B" also divides by pack and strip, and the others divide by strip. For
                 ' example, a box rate of 1000 with pack 10, strip 10 and breakable 1 gives 10 per
@@ -414,12 +414,12 @@ Partial Public Class NS_IssuetoPatientDup
                 If BLoose > 0 Then
                     Select Case MrpTypeCheck
                         Case "N"
-                            MhcActualRate = MhcactTAX / BreakableQty
+                            MhcActualRate = BatchMrp / BreakableQty
                         Case "B"
 
-                            MhcActualRate = MhcactTAX / BBatchItnPack / BBatchStrip / BreakableQty
+                            MhcActualRate = BatchMrp / BBatchItnPack / BBatchStrip / BreakableQty
                         Case Else
-                            MhcActualRate = MhcactTAX / BBatchStrip / BreakableQty
+                            MhcActualRate = BatchMrp / BBatchStrip / BreakableQty
                     End Select
                 End If
 
@@ -439,7 +439,7 @@ Partial Public Class NS_IssuetoPatientDup
                 taxper = Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("hidTxSlaper"), HtmlInputHidden).Value)
                 BatchCessPer = Val(DirectCast(RptBatchDet.Items(i).FindControl("hidCessper"), HtmlInputHidden).Value)
                 If BQty > 0 Then
-                    mhcPercalculate = MhcactTAX * taxper / 100
+                    mhcPercalculate = BatchMrp * taxper / 100
                     tsAmount = mhcPercalculate * BQty
 
 
@@ -447,12 +447,12 @@ Partial Public Class NS_IssuetoPatientDup
                     ' rate, except for the breakable qty.
                     Select Case MrpTypeCheck
                         Case "N"
-                            mhcActAmt = MhcactTAX * BQty
+                            mhcActAmt = BatchMrp * BQty
                         Case "B"
 
-                            mhcActAmt = MhcactTAX / BBatchItnPack / BBatchStrip * BQty
+                            mhcActAmt = BatchMrp / BBatchItnPack / BBatchStrip * BQty
                         Case Else
-                            mhcActAmt = MhcactTAX / BBatchStrip * BQty
+                            mhcActAmt = BatchMrp / BBatchStrip * BQty
                     End Select
                 End If
                 If BLoose > 0 Then

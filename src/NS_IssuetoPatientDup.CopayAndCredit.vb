@@ -140,7 +140,7 @@ Partial Public Class NS_IssuetoPatientDup
     ''' </summary>
     Protected Sub CheckIPCreditLimit(Optional ByVal Mode As String = "")
         Dim creditLimit As String = ""
-        Dim data As String()
+        Dim creditLimitFields As String()
         Dim obj As New ServiceEntryBLL
         Try
 
@@ -155,11 +155,11 @@ Partial Public Class NS_IssuetoPatientDup
 
                 lblCreditLimtBal.InnerText = ""
 
-                data = creditLimit.Split(CChar(","))
+                creditLimitFields = creditLimit.Split(CChar(","))
 
                 ' When the first field is not "Y", Save visibility is left as it was, so this
                 ' method never re-shows a hidden button.
-                If data(0) = "Y" Then
+                If creditLimitFields(0) = "Y" Then
                     If Mode.Length > 0 Then
                         If Mode <> "E" Then
                             btSave.Visible = False
@@ -170,7 +170,7 @@ Partial Public Class NS_IssuetoPatientDup
                         btSave.Visible = False
                     End If
                 End If
-                lblCreditLimt.InnerText = data(3)
+                lblCreditLimt.InnerText = creditLimitFields(3)
 
             End If
 

@@ -65,8 +65,8 @@ Partial Class NS_IssuetoPatientDup
         Dim PatTaxAmt As Double = 0
         Dim PatPayTax As Double = 0
         Dim CustmPayTax As Double = 0
-        Dim CessCredit As Double = 0
-        Dim CessDebit As Double = 0
+        Dim PatPayCess As Double = 0
+        Dim CustmPayCess As Double = 0
         Dim CessAmt As Double = 0
 
         Dim dtTaxdel As DataTable
@@ -96,34 +96,34 @@ Partial Class NS_IssuetoPatientDup
 
                     'Checking qty is blank for the current medicine
 
-                    Dim con As Control
-                    con = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
-                    If TryCast(con.FindControl("hidMedCode"), HtmlInputHidden).Value = "" Then
+                    Dim footerRow As Control
+                    footerRow = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
+                    If TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value = "" Then
                         gnfun.RunScript(Me, "ShowError('Warning','Enter Valid Medicine Name');", False)
-                        TryCast(con.FindControl("txtMedName"), HtmlInputText).Focus()
+                        TryCast(footerRow.FindControl("txtMedName"), HtmlInputText).Focus()
                         Exit Sub
                     Else
-                        MedCode = TryCast(con.FindControl("hidMedCode"), HtmlInputHidden).Value
+                        MedCode = TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value
                     End If
 
-                    If TryCast(con.FindControl("TxtQty"), HtmlInputText).Value = "" And Val(TryCast(con.FindControl("txtLoose"), HtmlInputText).Value) = 0 Then
+                    If TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Value = "" And Val(TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Value) = 0 Then
                         gnfun.RunScript(Me, "ShowError('Warning','Quantity cannot be blank');", False)
-                        TryCast(con.FindControl("TxtQty"), HtmlInputText).Focus()
+                        TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Focus()
                         Exit Sub
                     End If
 
                     If hidAllowTax.Value = "Y" Then
-                        If TryCast(con.FindControl("txtTaxDesc"), HtmlInputText).Value = "" Or TryCast(con.FindControl("hidTaxCode"), HtmlInputHidden).Value = "" Then
+                        If TryCast(footerRow.FindControl("txtTaxDesc"), HtmlInputText).Value = "" Or TryCast(footerRow.FindControl("hidTaxCode"), HtmlInputHidden).Value = "" Then
                             gnfun.RunScript(Me, "ShowError('Warning','Tax cannot be empty');", False)
-                            TryCast(con.FindControl("txtTaxDesc"), HtmlInputText).Focus()
+                            TryCast(footerRow.FindControl("txtTaxDesc"), HtmlInputText).Focus()
                             Exit Sub
                         End If
                     End If
 
 
-                    If Val(TryCast(con.FindControl("TxtQty"), HtmlInputText).Value) = 0 And Val(TryCast(con.FindControl("txtLoose"), HtmlInputText).Value) = 0 Then
+                    If Val(TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Value) = 0 And Val(TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Value) = 0 Then
                         gnfun.RunScript(Me, "ShowError('Warning','Quantity cannot be zero');", False)
-                        TryCast(con.FindControl("TxtQty"), HtmlInputText).Focus()
+                        TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Focus()
                         Exit Sub
                     End If
 
@@ -285,16 +285,15 @@ Partial Class NS_IssuetoPatientDup
 
                     'Change to remove duplicate on 08-07-2016
 
-                    Dim ControlAtRight = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
 
                     If hdnMode.Value = "E" Then
 
-                        If ds.Select("MedCode='" & TryCast(ControlAtRight.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Slno<>'" & TryCast(ControlAtRight.FindControl("hidFootSlno"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count > 0 Then
+                        If ds.Select("MedCode='" & TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Slno<>'" & TryCast(footerRow.FindControl("hidFootSlno"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count > 0 Then
 
 
                             gnfun.RunScript(Me, "ShowError('Warning','Medicine Already added');", False)
                             Dim txt As HtmlInputText
-                            txt = ControlAtRight.FindControl("txtMedName")
+                            txt = footerRow.FindControl("txtMedName")
                             txt.Focus()
                             Exit Sub
 
@@ -302,12 +301,12 @@ Partial Class NS_IssuetoPatientDup
 
                     End If
 
-                    If ds.Select("Slno='" & TryCast(ControlAtRight.FindControl("hidFootSlno"), HtmlInputHidden).Value & "'").Count <> 0 And hdnMode.Value = "E" Then
-                        dr = ds.Select("Slno='" & TryCast(ControlAtRight.FindControl("hidFootSlno"), HtmlInputHidden).Value & "'").FirstOrDefault
+                    If ds.Select("Slno='" & TryCast(footerRow.FindControl("hidFootSlno"), HtmlInputHidden).Value & "'").Count <> 0 And hdnMode.Value = "E" Then
+                        dr = ds.Select("Slno='" & TryCast(footerRow.FindControl("hidFootSlno"), HtmlInputHidden).Value & "'").FirstOrDefault
 
                     Else
 
-                        If ds.Select("MedCode='" & TryCast(ControlAtRight.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count = 0 Then
+                        If ds.Select("MedCode='" & TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count = 0 Then
 
                             dr = ds.NewRow
 
@@ -318,7 +317,7 @@ Partial Class NS_IssuetoPatientDup
                         Else
                             gnfun.RunScript(Me, "ShowError('Warning','Medicine Already added');", False)
                             Dim txt As HtmlInputText
-                            txt = ControlAtRight.FindControl("txtMedName")
+                            txt = footerRow.FindControl("txtMedName")
                             txt.Focus()
                             Exit Sub
 
@@ -326,48 +325,48 @@ Partial Class NS_IssuetoPatientDup
 
                     End If
 
-                    dr("MedDesc") = TryCast(ControlAtRight.FindControl("txtMedName"), HtmlInputText).Value
-                    dr("MedCode") = TryCast(ControlAtRight.FindControl("hidMedCode"), HtmlInputHidden).Value
+                    dr("MedDesc") = TryCast(footerRow.FindControl("txtMedName"), HtmlInputText).Value
+                    dr("MedCode") = TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value
                     MedCode = dr("MedCode").ToString
 
-                    dr("Qty") = TryCast(ControlAtRight.FindControl("TxtQty"), HtmlInputText).Value
-                    dr("Loose") = TryCast(ControlAtRight.FindControl("txtLoose"), HtmlInputText).Value
+                    dr("Qty") = TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Value
+                    dr("Loose") = TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Value
 
-                    dr("Breakable") = TryCast(ControlAtRight.FindControl("hidbreakable"), HtmlInputHidden).Value
-                    dr("BreakableQty") = TryCast(ControlAtRight.FindControl("hidbreakableQty"), HtmlInputHidden).Value
+                    dr("Breakable") = TryCast(footerRow.FindControl("hidbreakable"), HtmlInputHidden).Value
+                    dr("BreakableQty") = TryCast(footerRow.FindControl("hidbreakableQty"), HtmlInputHidden).Value
 
-                    breakableQty = Val(TryCast(ControlAtRight.FindControl("hidbreakableQty"), HtmlInputHidden).Value)
+                    breakableQty = Val(TryCast(footerRow.FindControl("hidbreakableQty"), HtmlInputHidden).Value)
                     If breakableQty = 0 Then breakableQty = 1
-                    dr("Discount") = TryCast(ControlAtRight.FindControl("TxtDiscount"), HtmlInputText).Value
-                    dr("DiscountPer") = TryCast(ControlAtRight.FindControl("txtDiscountPer"), HtmlInputText).Value
+                    dr("Discount") = TryCast(footerRow.FindControl("TxtDiscount"), HtmlInputText).Value
+                    dr("DiscountPer") = TryCast(footerRow.FindControl("txtDiscountPer"), HtmlInputText).Value
 
-                    dr("Coper") = TryCast(ControlAtRight.FindControl("txtCoper"), HtmlInputText).Value
-                    dr("CopayAmt") = TryCast(ControlAtRight.FindControl("txtcopayment"), HtmlInputText).Value
-                    dr("Stockable") = TryCast(ControlAtRight.FindControl("hidStockable"), HtmlInputHidden).Value
-                    dr("BatchRqd") = TryCast(ControlAtRight.FindControl("hidBatchRqd"), HtmlInputHidden).Value
-                    dr("TotalAmount") = TryCast(ControlAtRight.FindControl("hidTotalValue"), HtmlInputHidden).Value
+                    dr("Coper") = TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Value
+                    dr("CopayAmt") = TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Value
+                    dr("Stockable") = TryCast(footerRow.FindControl("hidStockable"), HtmlInputHidden).Value
+                    dr("BatchRqd") = TryCast(footerRow.FindControl("hidBatchRqd"), HtmlInputHidden).Value
+                    dr("TotalAmount") = TryCast(footerRow.FindControl("hidTotalValue"), HtmlInputHidden).Value
                     dr("MedTax") = hidSalesTax.Value
                     dr("MedCess") = hidSalesCess.Value
-                    dr("BmcSlno") = TryCast(ControlAtRight.FindControl("hidFootBmcSlno"), HtmlInputHidden).Value
-                    dr("DocType") = TryCast(ControlAtRight.FindControl("hidFootDocType"), HtmlInputHidden).Value
-                    dr("ItemSlno") = TryCast(ControlAtRight.FindControl("hidFootItemSlno"), HtmlInputHidden).Value
-                    dr("DocNo") = TryCast(ControlAtRight.FindControl("hidFootDocNo"), HtmlInputHidden).Value
-                    dr("Scheme") = TryCast(ControlAtRight.FindControl("hidFootScheme"), HtmlInputHidden).Value
+                    dr("BmcSlno") = TryCast(footerRow.FindControl("hidFootBmcSlno"), HtmlInputHidden).Value
+                    dr("DocType") = TryCast(footerRow.FindControl("hidFootDocType"), HtmlInputHidden).Value
+                    dr("ItemSlno") = TryCast(footerRow.FindControl("hidFootItemSlno"), HtmlInputHidden).Value
+                    dr("DocNo") = TryCast(footerRow.FindControl("hidFootDocNo"), HtmlInputHidden).Value
+                    dr("Scheme") = TryCast(footerRow.FindControl("hidFootScheme"), HtmlInputHidden).Value
 
-                    dr("TaxDesc") = TryCast(ControlAtRight.FindControl("hidTaxDesc"), HtmlInputHidden).Value
-                    dr("TaxPer") = TryCast(ControlAtRight.FindControl("hidTaxPer"), HtmlInputHidden).Value
-                    dr("Cessper") = TryCast(ControlAtRight.FindControl("hidCessper"), HtmlInputHidden).Value
-                    dr("TaxAmount") = TryCast(ControlAtRight.FindControl("hidTaxAmount"), HtmlInputHidden).Value
-                    dr("CessAmount") = TryCast(ControlAtRight.FindControl("hidCessAmount"), HtmlInputHidden).Value
-                    dr("TaxCode") = TryCast(ControlAtRight.FindControl("hidTaxCode"), HtmlInputHidden).Value
-                    dr("ActTaxcode") = TryCast(ControlAtRight.FindControl("hidActTaxCode"), HtmlInputHidden).Value
+                    dr("TaxDesc") = TryCast(footerRow.FindControl("hidTaxDesc"), HtmlInputHidden).Value
+                    dr("TaxPer") = TryCast(footerRow.FindControl("hidTaxPer"), HtmlInputHidden).Value
+                    dr("Cessper") = TryCast(footerRow.FindControl("hidCessper"), HtmlInputHidden).Value
+                    dr("TaxAmount") = TryCast(footerRow.FindControl("hidTaxAmount"), HtmlInputHidden).Value
+                    dr("CessAmount") = TryCast(footerRow.FindControl("hidCessAmount"), HtmlInputHidden).Value
+                    dr("TaxCode") = TryCast(footerRow.FindControl("hidTaxCode"), HtmlInputHidden).Value
+                    dr("ActTaxcode") = TryCast(footerRow.FindControl("hidActTaxCode"), HtmlInputHidden).Value
                     dr("ou_code") = Session("OutletCode")
 
-                    Amount = Val(TryCast(ControlAtRight.FindControl("hidTaxAmount"), HtmlInputHidden).Value)
-                    CoperValue = Val(TryCast(ControlAtRight.FindControl("txtCoper"), HtmlInputText).Value)
+                    Amount = Val(TryCast(footerRow.FindControl("hidTaxAmount"), HtmlInputHidden).Value)
+                    CoperValue = Val(TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Value)
 
-                    sPayType = TryCast(ControlAtRight.FindControl("hidFootScheme"), HtmlInputHidden).Value
-                    CessAmt = Val(TryCast(ControlAtRight.FindControl("hidCessAmount"), HtmlInputHidden).Value)
+                    sPayType = TryCast(footerRow.FindControl("hidFootScheme"), HtmlInputHidden).Value
+                    CessAmt = Val(TryCast(footerRow.FindControl("hidCessAmount"), HtmlInputHidden).Value)
 
 
                     If (hidMhcGst.Value = "V" Or hidMhcGst.Value = "Y") And hfGSTTIpPatient.Value <> "N" Then
@@ -378,27 +377,27 @@ Partial Class NS_IssuetoPatientDup
 
                                 PatPayTax = Math.Round(CDec(PatTaxAmt), CInt(decimalCount))
 
-                                CessCredit = CessAmt * CoperValue / 100
-                                CessCredit = Math.Round(CDec(CessCredit), CInt(decimalCount))
+                                PatPayCess = CessAmt * CoperValue / 100
+                                PatPayCess = Math.Round(CDec(PatPayCess), CInt(decimalCount))
 
                             Else
                                 PatPayTax = Amount
-                                CessCredit = CessAmt
+                                PatPayCess = CessAmt
                             End If
                         Else
                             PatPayTax = Amount
-                            CessCredit = CessAmt
+                            PatPayCess = CessAmt
                         End If
 
                         CustmPayTax = Amount - PatPayTax
-                        CessDebit = CessAmt - CessCredit
+                        CustmPayCess = CessAmt - PatPayCess
 
                     End If
 
                     dr("PatPayTax") = PatPayTax
                     dr("CusPayTax") = CustmPayTax
-                    dr("CessCh") = CessCredit
-                    dr("CessCr") = CessDebit
+                    dr("CessCh") = PatPayCess
+                    dr("CessCr") = CustmPayCess
 
                     Discount = dr("Discount").ToString
                     DiscountPer = dr("DiscountPer").ToString
@@ -406,7 +405,7 @@ Partial Class NS_IssuetoPatientDup
 
                     copayment = dr("CopayAmt").ToString
 
-                    If ds.Select("MedCode='" & TryCast(ControlAtRight.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count = 0 Then
+                    If ds.Select("MedCode='" & TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value & "' AND Removed <> " & 1 & "").Count = 0 Then
                         ds.Rows.Add(dr)
                     End If
 
@@ -417,7 +416,7 @@ Partial Class NS_IssuetoPatientDup
                     Dim GrossValue1 As Double
 
                     '                     BEGIN            BATCH TABLE SAVE LOGIC================================
-                    Dim iRowCount1, iRowCount2 As Double
+                    Dim BatchItnPack, BatchStrip As Double
 
                     For k = 0 To RptBatchDet.Items.Count - 1
                         chk1 = New HtmlInputCheckBox
@@ -431,10 +430,10 @@ Partial Class NS_IssuetoPatientDup
                             If pakageType = "" Then
                                 pakageType = "N"
                             End If
-                            iRowCount2 = IIf(TryCast(RptBatchDet.Items(k).FindControl("hidStrip"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(RptBatchDet.Items(k).FindControl("hidStrip"), HtmlInputHidden).Value)))
-                            If iRowCount2 = 0 Then iRowCount2 = 1
-                            iRowCount1 = IIf(TryCast(RptBatchDet.Items(k).FindControl("hidItnPack"), HtmlInputHidden).Value = "", 0, Convert.ToDouble(CType(RptBatchDet.Items(k).FindControl("hidItnPack"), HtmlInputHidden).Value))
-                            If iRowCount1 = 0 Then iRowCount1 = 1
+                            BatchStrip = IIf(TryCast(RptBatchDet.Items(k).FindControl("hidStrip"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(RptBatchDet.Items(k).FindControl("hidStrip"), HtmlInputHidden).Value)))
+                            If BatchStrip = 0 Then BatchStrip = 1
+                            BatchItnPack = IIf(TryCast(RptBatchDet.Items(k).FindControl("hidItnPack"), HtmlInputHidden).Value = "", 0, Convert.ToDouble(CType(RptBatchDet.Items(k).FindControl("hidItnPack"), HtmlInputHidden).Value))
+                            If BatchItnPack = 0 Then BatchItnPack = 1
                             dr1("MedCode") = MedCode
                             dr1("Qty") = TryCast(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value
                             dr1("Loose") = TryCast(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value
@@ -448,10 +447,10 @@ Partial Class NS_IssuetoPatientDup
                                         GrossValue = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value)
 
                                     Case "B"
-                                        GrossValue = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / iRowCount1 / iRowCount2 * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value)
+                                        GrossValue = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / BatchItnPack / BatchStrip * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value)
 
                                     Case Else
-                                        GrossValue = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / iRowCount2 * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value)
+                                        GrossValue = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / BatchStrip * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBQty"), HtmlInputText).Value)
 
                                 End Select
                             End If
@@ -463,10 +462,10 @@ Partial Class NS_IssuetoPatientDup
                                         GrossValue1 = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / breakableQty * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value)
 
                                     Case "B"
-                                        GrossValue1 = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / iRowCount1 / iRowCount2 / breakableQty * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value)
+                                        GrossValue1 = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / BatchItnPack / BatchStrip / breakableQty * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value)
 
                                     Case Else
-                                        GrossValue1 = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / iRowCount2 / breakableQty * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value)
+                                        GrossValue1 = CDbl(CType(RptBatchDet.Items(k).FindControl("hidBMRP"), HtmlInputHidden).Value) / BatchStrip / breakableQty * CDbl(CType(RptBatchDet.Items(k).FindControl("TxtBLoose"), HtmlInputText).Value)
 
                                 End Select
                             End If
@@ -652,63 +651,63 @@ Partial Class NS_IssuetoPatientDup
                     For i5 As Integer = 0 To RptMedicine.Items.Count - 1
 
                         If e.CommandArgument = TryCast(RptMedicine.Items(i5).FindControl("hidslno"), HtmlInputHidden).Value Then
-                            Dim Controls As Control
+                            Dim footerRow As Control
 
-                            Controls = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
-                            TryCast(Controls.FindControl("txtMedName"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidMeddesc"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidMedCode"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidMedCode"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("TxtQty"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hdnQty"), HtmlInputHidden).Value.Trim
-                            TryCast(Controls.FindControl("txtLoose"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hdnLoose"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidFootSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidslno"), HtmlInputHidden).Value
+                            footerRow = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
+                            TryCast(footerRow.FindControl("txtMedName"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidMeddesc"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidMedCode"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hdnQty"), HtmlInputHidden).Value.Trim
+                            TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hdnLoose"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidslno"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("hidbreakable"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBreakable"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidbreakableQty"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBreakableQty"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidbreakable"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBreakable"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidbreakableQty"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBreakableQty"), HtmlInputHidden).Value
 
 
-                            TryCast(Controls.FindControl("TxtDiscount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDisc"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtDiscountPer"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDiscper"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("TxtDiscount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDisc"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtDiscountPer"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDiscper"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("txtCoper"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCoper"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtcopayment"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCopayamt"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidStockable"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidStockable"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidBatchRqd"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBatchRqd"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCoper"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCopayamt"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidStockable"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidStockable"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidBatchRqd"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBatchRqd"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("hidFootBmcSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBmcSlno"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidFootDocType"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDocType"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidFootItemSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidItemSlno"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidFootDocNo"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDocNo"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidFootScheme"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidScheme"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootBmcSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidBmcSlno"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootDocType"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDocType"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootItemSlno"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidItemSlno"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootDocNo"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidDocNo"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidFootScheme"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidScheme"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("txtTaxDesc"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxDesc"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtTaxPer"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxPer"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtCessper"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessper"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtTaxDesc"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxDesc"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtTaxPer"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxPer"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtCessper"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessper"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("hidCessper"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessper"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtTaxAmount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxAmount"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("txtCessAmount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessAmount"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidCessper"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessper"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtTaxAmount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxAmount"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("txtCessAmount"), HtmlInputText).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessAmount"), HtmlInputHidden).Value
 
-                            TryCast(Controls.FindControl("hidTaxDesc"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxDesc"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidTaxPer"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxPer"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidTaxAmount"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxAmount"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidTaxCode"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxCode"), HtmlInputHidden).Value
-                            TryCast(Controls.FindControl("hidCessAmount"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessAmount"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidTaxDesc"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxDesc"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidTaxPer"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxPer"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidTaxAmount"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxAmount"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidTaxCode"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidTaxCode"), HtmlInputHidden).Value
+                            TryCast(footerRow.FindControl("hidCessAmount"), HtmlInputHidden).Value = TryCast(RptMedicine.Items(i5).FindControl("hidCessAmount"), HtmlInputHidden).Value
 
                             If TryCast(RptMedicine.Items(i5).FindControl("hidbreakable"), HtmlInputHidden).Value = "Y" Then
-                                TryCast(Controls.FindControl("txtLoose"), HtmlInputText).Disabled = False
+                                TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Disabled = False
                             Else
-                                TryCast(Controls.FindControl("txtLoose"), HtmlInputText).Disabled = True
+                                TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Disabled = True
                             End If
 
                             Select Case TryCast(RptMedicine.Items(i5).FindControl("hidScheme"), HtmlInputHidden).Value
                                 Case "N"
-                                    TryCast(Controls.FindControl("txtCoper"), HtmlInputText).Disabled = True
-                                    TryCast(Controls.FindControl("txtcopayment"), HtmlInputText).Disabled = True
+                                    TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Disabled = True
+                                    TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Disabled = True
                                 Case "Y"
-                                    TryCast(Controls.FindControl("txtCoper"), HtmlInputText).Disabled = False
-                                    TryCast(Controls.FindControl("txtcopayment"), HtmlInputText).Disabled = False
+                                    TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Disabled = False
+                                    TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Disabled = False
                                 Case Else
-                                    TryCast(Controls.FindControl("txtCoper"), HtmlInputText).Disabled = True
-                                    TryCast(Controls.FindControl("txtcopayment"), HtmlInputText).Disabled = True
+                                    TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Disabled = True
+                                    TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Disabled = True
                             End Select
 
                             Dim Data As Repeater
@@ -749,10 +748,10 @@ Partial Class NS_IssuetoPatientDup
                                     pakageType = "N"
                                 End If
 
-                                Dim iRowCount2 As Double = IIf(TryCast(Data.Items(k3).FindControl("hidAStrip"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(Data.Items(k3).FindControl("hidAStrip"), HtmlInputHidden).Value)))
-                                If iRowCount2 = 0 Then iRowCount2 = 1
-                                Dim iRowCount1 As Double = IIf(TryCast(Data.Items(k3).FindControl("hidAItnPack"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(Data.Items(k3).FindControl("hidAItnPack"), HtmlInputHidden).Value)))
-                                If iRowCount1 = 0 Then iRowCount1 = 1
+                                Dim BatchStrip As Double = IIf(TryCast(Data.Items(k3).FindControl("hidAStrip"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(Data.Items(k3).FindControl("hidAStrip"), HtmlInputHidden).Value)))
+                                If BatchStrip = 0 Then BatchStrip = 1
+                                Dim BatchItnPack As Double = IIf(TryCast(Data.Items(k3).FindControl("hidAItnPack"), HtmlInputHidden).Value = "", 0, Convert.ToDouble((TryCast(Data.Items(k3).FindControl("hidAItnPack"), HtmlInputHidden).Value)))
+                                If BatchItnPack = 0 Then BatchItnPack = 1
                                 If Val(TryCast(Data.Items(k3).FindControl("hidAQty"), HtmlInputHidden).Value) <> 0 Then
                                     Select Case pakageType
                                         Case "N"
@@ -760,11 +759,11 @@ Partial Class NS_IssuetoPatientDup
 
 
                                         Case "B"
-                                            GrossValue = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / iRowCount1 / iRowCount2 * CDbl(CType(Data.Items(k3).FindControl("hidAQty"), HtmlInputHidden).Value)
+                                            GrossValue = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / BatchItnPack / BatchStrip * CDbl(CType(Data.Items(k3).FindControl("hidAQty"), HtmlInputHidden).Value)
 
 
                                         Case Else
-                                            GrossValue = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / iRowCount2 * CDbl(CType(Data.Items(k3).FindControl("hidAQty"), HtmlInputHidden).Value)
+                                            GrossValue = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / BatchStrip * CDbl(CType(Data.Items(k3).FindControl("hidAQty"), HtmlInputHidden).Value)
 
 
                                     End Select
@@ -777,11 +776,11 @@ Partial Class NS_IssuetoPatientDup
 
 
                                         Case "B"
-                                            GrossValue1 = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / iRowCount1 / iRowCount2 / breakableQty * CDbl(CType(Data.Items(k3).FindControl("hidALoose"), HtmlInputHidden).Value)
+                                            GrossValue1 = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / BatchItnPack / BatchStrip / breakableQty * CDbl(CType(Data.Items(k3).FindControl("hidALoose"), HtmlInputHidden).Value)
 
 
                                         Case Else
-                                            GrossValue1 = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / iRowCount2 / breakableQty * CDbl(CType(Data.Items(k3).FindControl("hidALoose"), HtmlInputHidden).Value)
+                                            GrossValue1 = CDbl(CType(Data.Items(k3).FindControl("hidAMrp"), HtmlInputHidden).Value) / BatchStrip / breakableQty * CDbl(CType(Data.Items(k3).FindControl("hidALoose"), HtmlInputHidden).Value)
 
 
 
@@ -839,36 +838,36 @@ Partial Class NS_IssuetoPatientDup
             Case "ClearRow"
                 Try
                     'Clear Textbox----------------------------------------
-                    Dim Controls As Control
+                    Dim footerRow As Control
 
-                    Controls = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
-                    TryCast(Controls.FindControl("hidMedCode"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("txtMedName"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("TxtQty"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("hidStockable"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidQoh"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("txtLoose"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("hidAmount"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidBatchRqd"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("TxtDiscount"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtDiscountPer"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("hidTotalValue"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("txtCoper"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtcopayment"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("hidFootScheme"), HtmlInputHidden).Value = ""
+                    footerRow = RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0)
+                    TryCast(footerRow.FindControl("hidMedCode"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("txtMedName"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("TxtQty"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("hidStockable"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidQoh"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("txtLoose"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("hidAmount"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidBatchRqd"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("TxtDiscount"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtDiscountPer"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("hidTotalValue"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("txtCoper"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtcopayment"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("hidFootScheme"), HtmlInputHidden).Value = ""
 
-                    TryCast(Controls.FindControl("txtTaxDesc"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtTaxAmount"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtCessAmount"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtTaxPer"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("txtCessper"), HtmlInputText).Value = ""
-                    TryCast(Controls.FindControl("hidTaxCode"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("txtTaxDesc"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtTaxAmount"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtCessAmount"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtTaxPer"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("txtCessper"), HtmlInputText).Value = ""
+                    TryCast(footerRow.FindControl("hidTaxCode"), HtmlInputHidden).Value = ""
 
-                    TryCast(Controls.FindControl("hidTaxDesc"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidTaxAmount"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidCessAmount"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidTaxPer"), HtmlInputHidden).Value = ""
-                    TryCast(Controls.FindControl("hidCessper"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidTaxDesc"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidTaxAmount"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidCessAmount"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidTaxPer"), HtmlInputHidden).Value = ""
+                    TryCast(footerRow.FindControl("hidCessper"), HtmlInputHidden).Value = ""
 
                     Dim dtBatch As DataTable
                     Dim dtBatchCLone As DataTable

@@ -24,7 +24,7 @@ Partial Public Class NS_IssuetoPatientDup
     Private Sub FillPatientInfo()
 
         Dim j As Integer
-        Dim strSearch As String = ""
+        Dim strPatientName As String = ""
         Dim patSex As String = ""
         Dim patAge As String = ""
         Dim Strdoctorcode As String = ""
@@ -33,7 +33,7 @@ Partial Public Class NS_IssuetoPatientDup
         Dim drDataRow As Data.DataRow
         Dim PtNo1 As String
 
-        Dim strname As String
+        Dim strIssueNo As String
 
         Dim PatName As String = ""
         Dim strPatAge As String = ""
@@ -144,7 +144,7 @@ Partial Public Class NS_IssuetoPatientDup
                 ' The patient is read again without the IP filter so the name, address and
                 ' credit-limit fields load the same way on both paths.
                 dtPatData = bllPatient.GetPatientById(PtNo1, "", "", "", "")
-                strSearch = dtPatData.Rows(0).Item("PTC_PTNAME").ToString
+                strPatientName = dtPatData.Rows(0).Item("PTC_PTNAME").ToString
 
                 hidIpNo.Value = strouIpno
 
@@ -199,7 +199,7 @@ Partial Public Class NS_IssuetoPatientDup
                     End If
                     patSex = patSex & dtPatData.Rows(0).Item("PTN_DAYAGE") & "D"
                 End If
-                Div_Patient_Name.InnerHtml = Server.HtmlEncode(strSearch) & "&nbsp;,&nbsp; " & " <span>" & patSex & "</span>"
+                Div_Patient_Name.InnerHtml = Server.HtmlEncode(strPatientName) & "&nbsp;,&nbsp; " & " <span>" & patSex & "</span>"
 
             End If
 
@@ -221,8 +221,8 @@ Partial Public Class NS_IssuetoPatientDup
             HidDocCode.Value = strDoCode.Trim
 
             ' An issue number is generated from the session's outlet each time this method runs.
-            strname = _issuetoPatBll.GenIssueNoForIssueToPatients(strOukey)
-            Div_Issue_Number.InnerText = strname
+            strIssueNo = _issuetoPatBll.GenIssueNoForIssueToPatients(strOukey)
+            Div_Issue_Number.InnerText = strIssueNo
 
             Dim dtInsuranceDataDetails As DataTable
             dtInsuranceDataDetails = _issuetoPatBll.GetIsuranceDataDetails(strouIpno)

@@ -22,13 +22,13 @@ Partial Public Class NS_IssuetoPatientDup
                 If ValidatePage() Then
 
                     If Not hdnActionState.Value = "ContinueSave" Then
-                        Dim ItemDetails As String = "", icount As Integer, TaxInfo As String()
+                        Dim CreditLimitResult As String = "", icount As Integer, CreditLimitFields As String()
 
                         Dim ObjService As New ServiceEntryBLL
 
                         dtItemDetails = New DataTable
                         dtItemDetails.Clear()
-                        ItemDetails = ""
+                        CreditLimitResult = ""
 
                         Dim HIDINSLIMIT As Double = 0
                         Dim InsuranceLimit As Double = 0
@@ -36,21 +36,21 @@ Partial Public Class NS_IssuetoPatientDup
                         Dim BillAmount As Double = 0
                         Dim InsOsAmount As Double = 0
 
-                        ItemDetails = ObjService.CreditLimit("I", Request.QueryString("IpNo"), hidins_slno.Value, Session("HoCode").ToString.Trim, txtfinalamt.Value, 0)
+                        CreditLimitResult = ObjService.CreditLimit("I", Request.QueryString("IpNo"), hidins_slno.Value, Session("HoCode").ToString.Trim, txtfinalamt.Value, 0)
 
 
-                        If Not IsNothing(ItemDetails) And ItemDetails.Length > 0 Then
-                            TaxInfo = ItemDetails.Split(","c)
-                            If TaxInfo.Length > 0 Then
+                        If Not IsNothing(CreditLimitResult) And CreditLimitResult.Length > 0 Then
+                            CreditLimitFields = CreditLimitResult.Split(","c)
+                            If CreditLimitFields.Length > 0 Then
 
-                                If TaxInfo(0) = "Y" Then
-                                    _genFun.RunScript(Me, "ShowError('Warning','" & TaxInfo(3) & "');", True)
+                                If CreditLimitFields(0) = "Y" Then
+                                    _genFun.RunScript(Me, "ShowError('Warning','" & CreditLimitFields(3) & "');", True)
 
                                     Exit Function
-                                ElseIf TaxInfo(0) = "Q" Then
+                                ElseIf CreditLimitFields(0) = "Q" Then
 
                                     hdnActionState.Value = "ContinueSave"
-                                    _genFun.RunScript(Me, "UserMsgBox('" & TaxInfo(3) & "','Save Confirmation')", False)
+                                    _genFun.RunScript(Me, "UserMsgBox('" & CreditLimitFields(3) & "','Save Confirmation')", False)
 
                                     Exit Function
                                 End If

@@ -56,10 +56,10 @@ Partial Public Class NS_IssuetoPatientDup
         Dim totCopaymentper As Double = 0
         Dim TotTax As Double = 0
         Dim Taxtype As String = ""
-        Dim tot1 As Double = 0
-        Dim tot2 As Double = 0
-        Dim tot3 As Double = 0
-        Dim tot4 As Double = 0
+        Dim batchTax As Double = 0
+        Dim totCessCh As Double = 0
+        Dim totCessCr As Double = 0
+        Dim batchCess As Double = 0
         Dim totAdjust As Double = 0
         Dim totalCess As Double = 0
         Dim TotalCusPayTax As Double = 0
@@ -94,14 +94,14 @@ Partial Public Class NS_IssuetoPatientDup
                                 If gstNetTax = "Y" Then
                                     Dim sVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value)
                                     Dim dVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidADisc"), HtmlControls.HtmlInputHidden).Value)
-                                    tot1 = ((sVal - dVal) * Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) / 100
-                                    tot4 = ((sVal - dVal) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value)) / 100
+                                    batchTax = ((sVal - dVal) * Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) / 100
+                                    batchCess = ((sVal - dVal) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value)) / 100
                                 Else
-                                    tot1 = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * (Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) / 100)
-                                    tot4 = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value) / 100
+                                    batchTax = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * (Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) / 100)
+                                    batchCess = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value) / 100
                                 End If
-                                TotTax += Round(tot1, Convert.ToInt32(decimalCount))
-                                totalCess += Round(tot4, Convert.ToInt32(decimalCount))
+                                TotTax += Round(batchTax, Convert.ToInt32(decimalCount))
+                                totalCess += Round(batchCess, Convert.ToInt32(decimalCount))
                             End If
                         Next
                     End With
@@ -120,10 +120,10 @@ Partial Public Class NS_IssuetoPatientDup
                             totalPatPayAmount = totalPatPayAmount + CType(1 / 10 ^ Convert.ToDouble(decimalCount), Double)
                         End If
                         TotalCusPayTax += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCusPayTax"), HtmlControls.HtmlInputHidden).Value)
-                        tot2 += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCessCh"), HtmlControls.HtmlInputHidden).Value)
-                        tot3 += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCessCr"), HtmlControls.HtmlInputHidden).Value)
+                        totCessCh += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCessCh"), HtmlControls.HtmlInputHidden).Value)
+                        totCessCr += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCessCr"), HtmlControls.HtmlInputHidden).Value)
                         Total = TotalCusPayTax + totalPatPayAmount
-                        totalCess = tot2 + tot3
+                        totalCess = totCessCh + totCessCr
                     End If
                     totalAmount += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidTotalAmount"), HtmlControls.HtmlInputHidden).Value)
                     totDiscount += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidDisc"), HtmlControls.HtmlInputHidden).Value)
@@ -184,10 +184,10 @@ Partial Public Class NS_IssuetoPatientDup
                 If hidMhcGst.Value = "V" Or hidMhcGst.Value = "Y" Then
                     CusPayTax.Value = TotalCusPayTax
                     PatPayTax.Value = totalPatPayAmount
-                    txtCessCh.Value = tot2
-                    txtCessCr.Value = tot3
+                    txtCessCh.Value = totCessCh
+                    txtCessCr.Value = totCessCr
                     totCusPayAmount.Value = credit + TotalCusPayTax - TotTax
-                    totPatPayAmount.Value = Round(totCopayment + totNonInsuredAmount + totalPatPayAmount + tot2, Convert.ToInt32(decimalCount))
+                    totPatPayAmount.Value = Round(totCopayment + totNonInsuredAmount + totalPatPayAmount + totCessCh, Convert.ToInt32(decimalCount))
                 End If
 
 
@@ -199,8 +199,8 @@ Partial Public Class NS_IssuetoPatientDup
                 txtpatpayable.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value)
                 If hidMhcGst.Value = "V" Or hidMhcGst.Value = "Y" Then
                     PatPayTax.Value = Convert.ToDouble(totalPatPayAmount)
-                    txtCessCh.Value = tot2
-                    totPatPayAmount.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value) + Convert.ToDouble(totalPatPayAmount) + tot2
+                    txtCessCh.Value = totCessCh
+                    totPatPayAmount.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value) + Convert.ToDouble(totalPatPayAmount) + totCessCh
                 End If
             End If
             If Val(txtdiscount.Value) > 0 Then
@@ -324,19 +324,19 @@ Partial Public Class NS_IssuetoPatientDup
                 hid_prev_imno = e.CommandSource.Attributes("data-imno").ToString()
                 hidprevReqNo.Value = e.CommandSource.Attributes("data-req").ToString()
                 hidPrevBmNo.Value = e.CommandSource.Attributes("data-imno").ToString()
-                Dim previousman As New Dictionary(Of String, String)
-                previousman.Add("IssuedPer", CType(e.Item.FindControl("hidissuedPer"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("SurType", CType(e.Item.FindControl("hidSurType"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("SurCode", CType(e.Item.FindControl("hidSurCode"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("SurName", CType(e.Item.FindControl("hidSurName"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("DisAuthCode", CType(e.Item.FindControl("hidDisAuthCode"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("DisAuthName", CType(e.Item.FindControl("hidDisAuthName"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("DisCategCode", CType(e.Item.FindControl("hidDisCategCode"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("DisCategory", CType(e.Item.FindControl("hidDisCategory"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("EntryDate", CType(e.Item.FindControl("lblBMD_DATE"), Label).Text)
-                previousman.Add("DocCode", CType(e.Item.FindControl("hidsdoccode"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("DocName", CType(e.Item.FindControl("hidsdocname"), HtmlControls.HtmlInputHidden).Value)
-                previousman.Add("ou_code", CType(e.Item.FindControl("hidOuCode"), HtmlControls.HtmlInputHidden).Value)
+                Dim previousIssue As New Dictionary(Of String, String)
+                previousIssue.Add("IssuedPer", CType(e.Item.FindControl("hidissuedPer"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("SurType", CType(e.Item.FindControl("hidSurType"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("SurCode", CType(e.Item.FindControl("hidSurCode"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("SurName", CType(e.Item.FindControl("hidSurName"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("DisAuthCode", CType(e.Item.FindControl("hidDisAuthCode"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("DisAuthName", CType(e.Item.FindControl("hidDisAuthName"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("DisCategCode", CType(e.Item.FindControl("hidDisCategCode"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("DisCategory", CType(e.Item.FindControl("hidDisCategory"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("EntryDate", CType(e.Item.FindControl("lblBMD_DATE"), Label).Text)
+                previousIssue.Add("DocCode", CType(e.Item.FindControl("hidsdoccode"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("DocName", CType(e.Item.FindControl("hidsdocname"), HtmlControls.HtmlInputHidden).Value)
+                previousIssue.Add("ou_code", CType(e.Item.FindControl("hidOuCode"), HtmlControls.HtmlInputHidden).Value)
                 RptBatchDet.Visible = True
                 RptMedicine.Visible = True
 
@@ -344,7 +344,7 @@ Partial Public Class NS_IssuetoPatientDup
                 RptMasterData.Visible = False
                 hidRemovedMode.Value = "E"
                 hidData.Visible = True
-                FillData(hid_prev_req, hid_prev_imno, previousman)
+                FillData(hid_prev_req, hid_prev_imno, previousIssue)
         End Select
     End Sub
 

@@ -99,29 +99,29 @@ Partial Public Class NS_IssuetoPatientDup
             ' The admit date is shown in 12-hour form with an AM/PM marker.
             divLbl_AdmitDate.InnerText = objGen.GetDateString(CDate(dtPtinfo.Rows(0)("AdmitDate")), "dd/MM/yyyy hh:mm:ss tt")
 
-            Dim Usercision As String
-            Usercision = "<span>"
+            Dim sexAge As String
+            sexAge = "<span>"
             Dim sex As String = dtPtinfo.Rows(0)("SEX")
-            Usercision = Usercision + Server.HtmlEncode(sex) + "/"
+            sexAge = sexAge + Server.HtmlEncode(sex) + "/"
             ' Each age part is added only when it is non-null and above zero. For example, sex "F"
             ' with ages 0, 3 and 12 gives "<span>F/3M 12D</span>". When all three are zero, only
             ' "F/" remains.
             If (Not IsDBNull(dtPtinfo.Rows(0)("YearAge")) AndAlso dtPtinfo.Rows(0)("YearAge") > 0) Then
-                Usercision = Usercision & dtPtinfo.Rows(0)("YearAge").ToString() & "Y "
+                sexAge = sexAge & dtPtinfo.Rows(0)("YearAge").ToString() & "Y "
             End If
 
             If (Not IsDBNull(dtPtinfo.Rows(0)("MonthAge")) AndAlso dtPtinfo.Rows(0)("MonthAge") > 0) Then
-                Usercision = Usercision + dtPtinfo.Rows(0)("MonthAge").ToString() + "M "
+                sexAge = sexAge + dtPtinfo.Rows(0)("MonthAge").ToString() + "M "
             End If
 
             If (Not IsDBNull(dtPtinfo.Rows(0)("DayAge")) AndAlso dtPtinfo.Rows(0)("DayAge") > 0) Then
-                Usercision = Usercision + dtPtinfo.Rows(0)("DayAge").ToString() + "D"
+                sexAge = sexAge + dtPtinfo.Rows(0)("DayAge").ToString() + "D"
             End If
 
-            Usercision = Usercision + "</span>"
+            sexAge = sexAge + "</span>"
             ' The name and sex are HTML-encoded because they go into InnerHtml. The other labels
             ' use InnerText, which encodes its own content.
-            Div_Patient_Name.InnerHtml = Server.HtmlEncode(Convert.ToString(dtPtinfo.Rows(0)("PatientName"))) & ",    " & Usercision
+            Div_Patient_Name.InnerHtml = Server.HtmlEncode(Convert.ToString(dtPtinfo.Rows(0)("PatientName"))) & ",    " & sexAge
 
             divLbl_NursingStation.InnerText = dtPtinfo.Rows(0)("NursingStation")
             divLbl_RoomType.InnerText = dtPtinfo.Rows(0)("RoomType")
