@@ -52,7 +52,7 @@ Partial Public Class NS_IssuetoPatientDup
         dtBatchTable.Columns.Add("BActLoose")
         dtBatchTable.Columns.Add("TaxAmountVal")
         dtBatchTable.Columns.Add("CessAmountVal")
-        Dim dtDummyTable As New DataTable
+        Dim dtDummyTable As DataTable
         ' This is an empty copy with the same columns, bound to clear the grid when a stock check
         ' fails.
         dtDummyTable = dtBatchTable.Clone
@@ -148,7 +148,7 @@ Partial Public Class NS_IssuetoPatientDup
                             ' batch so the loose branch below uses the same rate.
                             PsTax = Val(drBatch("ITN_MRP")) * Val(drBatch("TXN_SALPER").ToString) / 100
                             originalMRP = Val(drBatch("ITN_MRP")) + PsTax
-                            TaxAmount = Convert.ToDouble(originalMRP * 0 / 100)
+                            TaxAmount = originalMRP * 0 / 100
                             salPer = Val(drBatch("TXN_SALPER").ToString)
                         Else
                             If hdntaxChanged.Value <> "Y" Then
@@ -173,7 +173,7 @@ Partial Public Class NS_IssuetoPatientDup
                             originalMRP = Val(drBatch("ITN_MRP")) + PsTax
                             PsTax = (100 + salPer + CessPer) / 100
                             mhcacutal = Math.Truncate(originalMRP / PsTax * Math.Pow(10, decimalCount)) / Math.Pow(10, decimalCount)
-                            GstTaxAmount = Convert.ToDouble(mhcacutal * salPer / 100)
+                            GstTaxAmount = mhcacutal * salPer / 100
                         End If
                         ' Both branches fill BMrp with the batch rate. In GST mode it is the
                         ' pre-tax rate, otherwise the tax-inclusive rate. Only an empty Loose
@@ -279,7 +279,7 @@ Partial Public Class NS_IssuetoPatientDup
             Dim Cess As Double = 0.0
             Dim SalesTax As Double = 0.0
             Dim TotalAmt As Double = 0.0
-            If Convert.ToDouble(Val(Qty)) > Convert.ToDouble(TotalBalQty) Then
+            If Val(Qty) > TotalBalQty Then
                 _genFun.RunScript(Me, "ShowError('Warning','Stock Not Available')", False)
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("TxtQty"), HtmlInputText).Value = ""
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("TxtQty"), HtmlInputText).Focus()
@@ -289,22 +289,22 @@ Partial Public Class NS_IssuetoPatientDup
             End If
             ' Loose must not exceed the units in one whole unit. An equal value is allowed. If Qty
             ' is also empty or zero, the grid is cleared and nothing is allocated.
-            If Convert.ToDouble(Val(Loose)) > Convert.ToDouble(BreakableQty) Then
+            If Val(Loose) > BreakableQty Then
                 _genFun.RunScript(Me, "ShowError('Warning','Qty is greater than breakable qty')", False)
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Value = ""
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Focus()
                 Loose = ""
-                If Convert.ToDouble(Val(Qty)) <= 0 Then
+                If Val(Qty) <= 0 Then
                     RptBatchDet.DataSource = dtDummyTable
                     RptBatchDet.DataBind()
                     Exit Sub
                 End If
-            ElseIf Convert.ToDouble(Val(Loose)) > Convert.ToDouble(TotalBalLoose + (TotalBalQty * BreakableQty) - Val(IIf((Qty = ""), 0, Qty) * (BreakableQty))) Then
+            ElseIf Val(Loose) > TotalBalLoose + (TotalBalQty * BreakableQty) - Val(IIf((Qty = ""), 0, Qty) * (BreakableQty)) Then
                 _genFun.RunScript(Me, "ShowError('Warning','Stock Not Available')", False)
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Value = ""
                 DirectCast(RptMedicine.Controls(RptMedicine.Controls.Count - 1).Controls(0).FindControl("txtLoose"), HtmlInputText).Focus()
                 Loose = ""
-                If Convert.ToDouble(Val(Qty)) <= 0 Then
+                If Val(Qty) <= 0 Then
                     RptBatchDet.DataSource = dtDummyTable
                     RptBatchDet.DataBind()
                     Exit Sub
@@ -333,13 +333,13 @@ Partial Public Class NS_IssuetoPatientDup
                 If MrpTypeCheck = "" Then
                     MrpTypeCheck = "N"
                 End If
-                BBatchStrip = CType(If(DirectCast(RptBatchDet.Items(i).FindControl("hidStrip"), HtmlInputHidden).Value = "", 0.0, Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("hidStrip"), HtmlInputHidden).Value)), Double)
+                BBatchStrip = If(DirectCast(RptBatchDet.Items(i).FindControl("hidStrip"), HtmlInputHidden).Value = "", 0.0, Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("hidStrip"), HtmlInputHidden).Value))
                 ' A blank or zero strip or pack count becomes 1, so the rate divisions below never
                 ' divide by zero.
                 If BBatchStrip = 0 Then
                     BBatchStrip = 1
                 End If
-                BBatchItnPack = CType(If(DirectCast(RptBatchDet.Items(i).FindControl("hidItnPack"), HtmlInputHidden).Value = "", 0.0, Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("hidItnPack"), HtmlInputHidden).Value)), Double)
+                BBatchItnPack = If(DirectCast(RptBatchDet.Items(i).FindControl("hidItnPack"), HtmlInputHidden).Value = "", 0.0, Convert.ToDouble(DirectCast(RptBatchDet.Items(i).FindControl("hidItnPack"), HtmlInputHidden).Value))
 
                 If BBatchItnPack = 0 Then
                     BBatchItnPack = 1
@@ -359,21 +359,21 @@ Partial Public Class NS_IssuetoPatientDup
                     ' When only one of Qty and Loose is given, the other difference stays 0. The
                     ' empty value then yields 0 through Val below.
                     If Qty <> "" And Loose = "" Then
-                        plusMinusQty = Convert.ToDouble(BActualQty) - Convert.ToDouble(Val(Qty))
+                        plusMinusQty = BActualQty - Val(Qty)
                     ElseIf Loose <> "" And Qty = "" Then
-                        plusMinusLoose = Convert.ToDouble(BActualLoose) - Convert.ToDouble(Val(Loose))
+                        plusMinusLoose = BActualLoose - Val(Loose)
                     Else
-                        plusMinusQty = Convert.ToDouble(BActualQty) - Convert.ToDouble(Val(Qty))
-                        plusMinusLoose = Convert.ToDouble(BActualLoose) - Convert.ToDouble(Val(Loose))
+                        plusMinusQty = BActualQty - Val(Qty)
+                        plusMinusLoose = BActualLoose - Val(Loose)
                     End If
                 Else
                     If Qty <> "" And Loose = "" Then
-                        plusMinusQty = Convert.ToDouble(BActualQty) - Convert.ToDouble(Val(Qty))
+                        plusMinusQty = BActualQty - Val(Qty)
                     ElseIf Loose <> "" And Qty = "" Then
-                        plusMinusLoose = Convert.ToDouble(BActualLoose) - Convert.ToDouble(Val(Loose))
+                        plusMinusLoose = BActualLoose - Val(Loose)
                     Else
-                        plusMinusQty = Convert.ToDouble(BActualQty) - Convert.ToDouble(Val(Qty))
-                        plusMinusLoose = Convert.ToDouble(BActualLoose) - Convert.ToDouble(Val(Loose))
+                        plusMinusQty = BActualQty - Val(Qty)
+                        plusMinusLoose = BActualLoose - Val(Loose)
                     End If
                 End If
                 ' A shortfall takes the whole batch and carries the rest forward. Otherwise the

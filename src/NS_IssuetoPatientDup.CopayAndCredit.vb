@@ -18,8 +18,7 @@ Partial Public Class NS_IssuetoPatientDup
     Protected Sub btnCopayDummy_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCopayDummy.Click
         Try
             If Not hidScCode.Value = "" Then
-                Dim dt As New DataTable
-                dt = _issuetoPatBll.GetSchemeCopay(HttpContext.Current.Session("HoCode").ToString(), hidScCode.Value, hidITCODE.Value)
+                Dim dt As DataTable = _issuetoPatBll.GetSchemeCopay(HttpContext.Current.Session("HoCode").ToString(), hidScCode.Value, hidITCODE.Value)
                 If dt.Rows.Count > 0 Then
                     ' A co-pay percent already in hidCoparPer is kept and only the scheme status
                     ' is refreshed. Val gives 0 for blank or non-numeric text, so in that case the
@@ -124,7 +123,7 @@ Partial Public Class NS_IssuetoPatientDup
         FillRepeater()
         FillBatchRepeater()
 
-        Dim settingsData As New HospitalSettingsDto
+        Dim settingsData As HospitalSettingsDto
         Dim setBll As New SettingsBLL
         settingsData = setBll.GetHospitalSettings()
         decimalCount = Convert.ToDecimal(settingsData.HospitalDecimal)

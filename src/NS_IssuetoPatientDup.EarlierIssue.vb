@@ -125,7 +125,7 @@ Partial Public Class NS_IssuetoPatientDup
             ' Distinct keeps first-seen order, so Slno follows the order in which items first
             ' appear in dtIssue. A DBNull IT_CODE fails the DirectCast and ends the load in the
             ' Catch.
-            Dim distinctArray As String() = dtIssue.Rows.Cast(Of Object)().[Select](Function(x) [String].Concat(DirectCast(DirectCast(x, DataRow).Item("IT_CODE"), String), "")).Distinct().ToArray()
+            Dim distinctArray As String() = dtIssue.Rows.Cast(Of DataRow)().Select(Function(x) DirectCast(x("IT_CODE"), String)).Distinct().ToArray()
             Dim Slno As Integer = 0
             Dim row As DataRow
 

@@ -87,7 +87,6 @@ Partial Class NS_IssuetoPatientDup
 
                     Itemcount = RptBatchDet.Items.Count
 
-                    dtTaxdel = New DataTable
                     dtTaxdel = _DtChildtab.Clone
 
                     If Itemcount = 0 Then
@@ -192,7 +191,6 @@ Partial Class NS_IssuetoPatientDup
                         dr("ActTaxcode") = TryCast(RptMedicine.Items(i).FindControl("hidActTaxCode"), HtmlInputHidden).Value
 
                         Dim Data As Repeater
-                        Data = New Repeater
                         Data = RptMedicine.Items(i).FindControl("RptAllData")
 
                         Dim k5 As Integer
@@ -419,7 +417,6 @@ Partial Class NS_IssuetoPatientDup
                     Dim BatchItnPack, BatchStrip As Double
 
                     For k = 0 To RptBatchDet.Items.Count - 1
-                        chk1 = New HtmlInputCheckBox
                         GrossValue = 0
                         GrossValue1 = 0
                         chk1 = RptBatchDet.Items(k).FindControl("chksel")
@@ -526,8 +523,8 @@ Partial Class NS_IssuetoPatientDup
                     Dim dtBatchqty() As DataRow = dvGroupView.ToTable(False, "Qty").Select
                     Dim dtBatchamount() As DataRow = dvGroupView.ToTable(False, "Amount").Select
 
-                    TotalQty1 = Convert.ToDouble(dtBatchqty.Sum(Function(x) Val(x.Item("Qty"))))
-                    TotalAmount = Convert.ToDouble(dtBatchamount.Sum(Function(y) Convert.ToDouble(y.Item("Amount"))))
+                    TotalQty1 = dtBatchqty.Sum(Function(x) Val(x.Item("Qty")))
+                    TotalAmount = dtBatchamount.Sum(Function(y) Convert.ToDouble(y.Item("Amount")))
                     dr("TotalAmount") = Math.Round(TotalAmount, CInt(decimalCount))
                     RptMedicine.DataSource = ds
                     RptMedicine.DataBind()
@@ -574,7 +571,6 @@ Partial Class NS_IssuetoPatientDup
 
                     For KA As Integer = 0 To RptMedicine.Items.Count - 1
                         Dim Data As Repeater
-                        Data = New Repeater
                         Data = RptMedicine.Items(KA).FindControl("RptAllData")
                         Dim MedCodetxt As String
                         MedCodetxt = CType(RptMedicine.Items(KA).FindControl("hidMedCode"), HtmlInputHidden).Value
@@ -602,8 +598,6 @@ Partial Class NS_IssuetoPatientDup
                     btSave.Enabled = True
 
                     Dim dtBatchtbl As DataTable
-                    dtBatchtbl = New DataTable
-
                     dtBatchtbl = _DtChildtab.Clone
 
                     Dim dtBatchChildtbl As New DataTable
@@ -641,10 +635,6 @@ Partial Class NS_IssuetoPatientDup
                     dtBatchChildtbl.Columns.Add("TaxAmountVal")
                     dtBatchChildtbl.Columns.Add("CessAmountVal")
                     Dim drBatchC As DataRow
-
-                    Dim RptCurrent As Repeater
-
-                    RptCurrent = RptMedicine
 
                     ds.Clear()
 
@@ -712,7 +702,7 @@ Partial Class NS_IssuetoPatientDup
 
                             Dim Data As Repeater
 
-                            Data = RptCurrent.Items(i5).FindControl("RptAllData")
+                            Data = RptMedicine.Items(i5).FindControl("RptAllData")
 
                             For k3 As Integer = 0 To Data.Items.Count - 1
 
@@ -926,7 +916,6 @@ Partial Class NS_IssuetoPatientDup
                     dtGrid = ds.Clone
                     Dim total1 As Double
 
-                    dtbill = New DataTable
                     dtbill = _DtChildtab.Clone
                     ds.Clear()
 
@@ -1050,7 +1039,6 @@ Partial Class NS_IssuetoPatientDup
                     For i1 As Integer = 0 To RptMedicine.Items.Count - 1
                         If TryCast(RptMedicine.Items(i1).FindControl("hdnRemoved"), HtmlInputHidden).Value <> 1 Then
                             Dim data As Repeater
-                            data = New Repeater
                             data = RptMedicine.Items(i1).FindControl("RptAllData")
 
                             Dim MedCodetxt As String

@@ -67,8 +67,7 @@ Partial Public Class NS_IssuetoPatientDup
 
             ' Session("UserName") must be set, or ToString fails here.
             txtIssuedBy.Value = Session("UserName").ToString().Trim().ToUpper()
-            Dim ddt As New DataTable
-            ddt = objNS.GetDiscDetls
+            Dim ddt As DataTable = objNS.GetDiscDetls
             ' The mandatory flags are set only on first load. The hidden inputs carry them across
             ' postbacks for the "Y" checks below.
             If (ddt.Rows.Count > 0) Then
@@ -79,8 +78,7 @@ Partial Public Class NS_IssuetoPatientDup
 
         ' Unlike the block above, the tax settings are read on every request, so the hidden tax
         ' fields are refreshed on each postback.
-        Dim tblGst As New DataTable
-        tblGst = _issuetoPatBll.GetGstParameters(Session("HoCode"))
+        Dim tblGst As DataTable = _issuetoPatBll.GetGstParameters(Session("HoCode"))
         If tblGst.Rows.Count > 0 Then
             ' A null TaxOnNet, inpatient mode or ITMGST falls back to "N", and a null nil tax code
             ' or description falls back to empty text.
@@ -99,14 +97,13 @@ Partial Public Class NS_IssuetoPatientDup
         LoadSpecificRights()
         _genFun.RunScript(Me, "LoadDatePicker();", True)
 
-        Dim objHospSettings As New HospitalSettingsDto
+        Dim objHospSettings As HospitalSettingsDto
         Dim objHospSettingsBLL As New SettingsBLL
         objHospSettings = objHospSettingsBLL.GetHospitalSettings
 
 
         decimalCount = Convert.ToDecimal(objHospSettings.HospitalDecimal)
-        Dim mhcode As String = Session("HoCode").ToString()
-        hfmhcode.Value = mhcode
+        hfmhcode.Value = Session("HoCode").ToString()
         hdndecimalcount.Value = decimalCount
         ' Val gives 0 for blank or non-numeric text, so an empty discount disables both fields and
         ' drops the Mandatory class. This runs on every request, so the state follows the posted

@@ -262,9 +262,7 @@ Partial Public Class NS_IssuetoPatientDup
                 txtDisAuthority.Value = dtInsuranceDataDetails.Rows(0).Item("DAC_DESC").ToString
 
                 Dim objBLL As New Cylaza.Mediware.CAS.Domain.NSPatientSearchBLL
-                Dim dtCreditLimt As New DataTable
-
-                dtCreditLimt = objBLL.GetPatientCreditLimt(strouIpno, hidCuCode.Value)
+                Dim dtCreditLimt As DataTable = objBLL.GetPatientCreditLimt(strouIpno, hidCuCode.Value)
                 If dtCreditLimt.Rows.Count > 0 Then
                     ' The limit line appears only for a positive limit. The remaining line appears
                     ' only when some credit has been given. For example, limit 50000 and given
@@ -330,8 +328,7 @@ Partial Public Class NS_IssuetoPatientDup
             End If
 
             ' The counter code depends on the session outlet only, not on the patient.
-            Dim pCntrCode As String = _issuetoPatBll.GetPCCntrCode(Session("OutletCode"))
-            hidPC_CNTRCODE.Value = pCntrCode
+            hidPC_CNTRCODE.Value = _issuetoPatBll.GetPCCntrCode(Session("OutletCode"))
 
 
         Catch ex As Exception

@@ -14,7 +14,6 @@ Partial Public Class NS_IssuetoPatientDup
 
     Private Function SaveIssuetoPatient() As String
 
-        Dim dtItemDetails As DataTable
         Dim ISSSaveReturn As String = ""
         Try
             If hidRemovedMode.Value = "" Then
@@ -26,8 +25,6 @@ Partial Public Class NS_IssuetoPatientDup
 
                         Dim ObjService As New ServiceEntryBLL
 
-                        dtItemDetails = New DataTable
-                        dtItemDetails.Clear()
                         CreditLimitResult = ""
 
                         Dim HIDINSLIMIT As Double = 0
@@ -585,7 +582,7 @@ Partial Public Class NS_IssuetoPatientDup
                 _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name() & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
 
             End If
-            Return CStr(False)
+            Return "False"
         End Try
 
     End Function

@@ -108,7 +108,7 @@ Partial Public Class NS_IssuetoPatientDup
                     If gstExist = "Y" Then
                         TotTax = Truncate(TotTax * 10 ^ Convert.ToDouble(decimalCount)) / 10 ^ Convert.ToDouble(decimalCount)
                         If (TotTax * 10 ^ Convert.ToDouble(decimalCount)) Mod 2 <> 0 Then
-                            TotTax = TotTax + CType(1 / 10 ^ Convert.ToDouble(decimalCount), Double)
+                            TotTax = TotTax + 1 / 10 ^ Convert.ToDouble(decimalCount)
                         End If
                     Else
                         TotTax = Round(TotTax, Convert.ToInt32(decimalCount))
@@ -117,7 +117,7 @@ Partial Public Class NS_IssuetoPatientDup
                         totalPatPayAmount += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidPatPayTax"), HtmlControls.HtmlInputHidden).Value)
                         totalPatPayAmount = Truncate(totalPatPayAmount * 10 ^ Convert.ToDouble(decimalCount)) / 10 ^ Convert.ToDouble(decimalCount)
                         If (totalPatPayAmount * 10 ^ Convert.ToDouble(decimalCount)) Mod 2 <> 0 Then
-                            totalPatPayAmount = totalPatPayAmount + CType(1 / 10 ^ Convert.ToDouble(decimalCount), Double)
+                            totalPatPayAmount = totalPatPayAmount + 1 / 10 ^ Convert.ToDouble(decimalCount)
                         End If
                         TotalCusPayTax += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCusPayTax"), HtmlControls.HtmlInputHidden).Value)
                         totCessCh += Convert.ToDouble(CType(rptData.Items(i).FindControl("hidCessCh"), HtmlControls.HtmlInputHidden).Value)
@@ -198,9 +198,9 @@ Partial Public Class NS_IssuetoPatientDup
                 txtnoninsured.Value = totInsuredAmount
                 txtpatpayable.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value)
                 If hidMhcGst.Value = "V" Or hidMhcGst.Value = "Y" Then
-                    PatPayTax.Value = Convert.ToDouble(totalPatPayAmount)
+                    PatPayTax.Value = totalPatPayAmount
                     txtCessCh.Value = totCessCh
-                    totPatPayAmount.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value) + Convert.ToDouble(totalPatPayAmount) + totCessCh
+                    totPatPayAmount.Value = Convert.ToDouble(txtnoninsured.Value) + Convert.ToDouble(txtcopayment.Value) + totalPatPayAmount + totCessCh
                 End If
             End If
             If Val(txtdiscount.Value) > 0 Then
@@ -294,7 +294,6 @@ Partial Public Class NS_IssuetoPatientDup
                         Dim nsdto As NurseStationDto
                         Dim ns As NurseStationBLL
 
-                        nsdto = New NurseStationDto
                         ns = New NurseStationBLL
                         nsdto = ns.GetNurseParam(Session("OutletCode").ToString().Trim())
                         If (nsdto.BlockBillAfterverify) Then

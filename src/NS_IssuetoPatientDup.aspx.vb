@@ -127,8 +127,7 @@ Partial Public Class NS_IssuetoPatientDup
             divLbl_RoomType.InnerText = dtPtinfo.Rows(0)("RoomType")
             ' A null room description leaves the room label empty.
             If Not IsDBNull(dtPtinfo.Rows(0)("RMC_DESC")) Then
-                Dim desc As String = dtPtinfo.Rows(0)("RMC_DESC")
-                Div_Room.InnerText = desc
+                Div_Room.InnerText = dtPtinfo.Rows(0)("RMC_DESC")
             Else
                 Div_Room.InnerText = ""
             End If
