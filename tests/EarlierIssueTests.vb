@@ -1,8 +1,8 @@
-''' <summary>Jobs 11 to 14: the admission's earlier issues, opening one, cancelling one, removing items from one.</summary>
+''' <summary>The admission's earlier issues, opening one, cancelling one, removing items from one.</summary>
 Public Class EarlierIssueTests
 
     <Fact>
-    Public Sub Job11_ViewPreviousListsTheIssuesAndBackReturns()
+    Public Sub ViewPreviousListsTheIssuesAndBackReturns()
         Dim page As PageSession = PageSession.Ward(1)
         Dim first As String = page.SaveIssue("M003", "1"), second As String = page.SaveIssue("M003", "1")
         page.Post("BtnView")
@@ -24,7 +24,7 @@ Public Class EarlierIssueTests
     End Sub
 
     <Fact>
-    Public Sub Job11_AnotherOutletsIssuesShowOnlyWhenAskedAndNeverWithADeleteIcon()
+    Public Sub AnotherOutletsIssuesShowOnlyWhenAskedAndNeverWithADeleteIcon()
         PageSession.SiteExecute("INSERT INTO issue_header (bm_no, ou_code, ip_no, pt_no, bmd_date) VALUES ('OU2-1', 'OU2', 'IP000001', 'PT000001', now())")
         Dim page As PageSession = PageSession.Ward(1)
         page.SaveIssue("M003", "1")
@@ -43,7 +43,7 @@ Public Class EarlierIssueTests
     End Sub
 
     <Fact>
-    Public Sub Job12_ViewEntryOpensTheIssueReadOnly()
+    Public Sub ViewEntryOpensTheIssueReadOnly()
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M002", "3")
         page.AddMedicine("M003", "2")
@@ -68,7 +68,7 @@ Public Class EarlierIssueTests
     End Sub
 
     <Fact>
-    Public Sub Job13_DeleteEntryWithAReasonCancelsTheIssueAndReturnsItsStock()
+    Public Sub DeleteEntryWithAReasonCancelsTheIssueAndReturnsItsStock()
         Dim before As Decimal() = PageSession.Stock("M002", "A1")
         Dim page As PageSession = PageSession.Ward(1)
         Dim issueNo As String = page.SaveIssue("M002", "4")
@@ -85,7 +85,7 @@ Public Class EarlierIssueTests
     End Sub
 
     <Fact>
-    Public Sub Job13_ARefundedIssueOrOneInsideVerifiedBillingIsNotCancelled()
+    Public Sub ARefundedIssueOrOneInsideVerifiedBillingIsNotCancelled()
         Dim page As PageSession = PageSession.Ward(1)
         Dim refunded As String = page.SaveIssue("M003", "1")
         PageSession.SiteExecute("UPDATE issue_header SET bmc_refund = 'Y' WHERE bm_no = @p0", refunded)
@@ -104,7 +104,7 @@ Public Class EarlierIssueTests
     End Sub
 
     <Fact>
-    Public Sub Job14_RemovingAnItemOfAnEarlierIssueCancelsOnlyThatItem()
+    Public Sub RemovingAnItemOfAnEarlierIssueCancelsOnlyThatItem()
         Dim before As Decimal() = PageSession.Stock("M008", "I1")
         Dim page As PageSession = PageSession.Ward(2)
         page.AddMedicine("M002", "2", discount:=2)

@@ -1,4 +1,4 @@
-''' <summary>Jobs 3 to 9: picking a medicine and a quantity, scheme co-pay, adding, editing, clearing and deleting rows, the issue type.</summary>
+''' <summary>Picking a medicine and a quantity, scheme co-pay, adding, editing, clearing and deleting rows, the issue type.</summary>
 Public Class EntryRowTests
 
     Private Shared Function Values(ByVal page As PageSession, ByVal suffix As String) As String()
@@ -6,7 +6,7 @@ Public Class EntryRowTests
     End Function
 
     <Fact>
-    Public Sub Job3_AQuantityIsSpreadOverTheBatchesInOrder()
+    Public Sub AQuantityIsSpreadOverTheBatchesInOrder()
         Dim page As PageSession = PageSession.Ward(1)
         page.PickMedicine("M001")
         page.TypeQuantity("5")
@@ -28,7 +28,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job3_LooseUnitsAndEachRateTypeArePriced()
+    Public Sub LooseUnitsAndEachRateTypeArePriced()
         Dim page As PageSession = PageSession.Ward(1)
         page.PickMedicine("M004")
         page.TypeQuantity("6", "5")
@@ -44,7 +44,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job3_StockThatCannotServeTheQuantityIsRefused()
+    Public Sub StockThatCannotServeTheQuantityIsRefused()
         Dim page As PageSession = PageSession.Ward(1)
         Dim refusals As New Dictionary(Of String, String()) From {
             {"Stock Not Available", {"M001", "99", Nothing}}, {"Qty is greater than breakable qty", {"M004", "", "11"}},
@@ -75,7 +75,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ATaxPickedInTheBrowserIsCarriedIntoTheBatchesTheRowAndTheSave()
+    Public Sub ATaxPickedInTheBrowserIsCarriedIntoTheBatchesTheRowAndTheSave()
         Dim options As New ChromeOptions With {.BinaryLocation = "/usr/bin/chromium"}
         options.AddArguments("--headless", "--no-sandbox", "--disable-gpu", "--disable-dev-shm-usage", "--no-first-run",
                              "--disable-background-networking", "--disable-component-update", "--disable-sync")
@@ -98,7 +98,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job4_TheSchemeSetsCopayAndDiscountOnlyForAnInsuredPatient()
+    Public Sub TheSchemeSetsCopayAndDiscountOnlyForAnInsuredPatient()
         Dim insured As PageSession = PageSession.Ward(2)
         insured.PickMedicine("M001")
         Assert.Equal({"10.00", "5.00", "Y"}, {insured.Form(insured.Named("txtCoper")), insured.Form(insured.Named("txtDiscountPer")), insured.Form(insured.Named("hidFootScheme"))})
@@ -112,7 +112,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job5_AddRowAddsTheMedicineWithItsBatchesAndTheTotals()
+    Public Sub AddRowAddsTheMedicineWithItsBatchesAndTheTotals()
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M001", "5")
         Assert.Equal({"M001", "M001"}, Values(page, "hidAMedCode"))
@@ -126,7 +126,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job5_AnInsuredPatientsTotalsSplitCopayAndCredit()
+    Public Sub AnInsuredPatientsTotalsSplitCopayAndCredit()
         Dim page As PageSession = PageSession.Ward(2)
         page.PickMedicine("M001")
         page.TypeQuantity("5")
@@ -141,7 +141,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job5_AddRowRefusesAnIncompleteOrRepeatedRow()
+    Public Sub AddRowRefusesAnIncompleteOrRepeatedRow()
         Dim page As PageSession = PageSession.Ward(1)
         page.Post(page.Named("imgAdd"))
         Assert.Contains("ShowError('Warning','Enter Valid Medicine Name')", page.Html)
@@ -166,7 +166,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job6_EditRowPutsTheRowBackAndAddRowReplacesIt()
+    Public Sub EditRowPutsTheRowBackAndAddRowReplacesIt()
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M001", "5")
         page.AddMedicine("M002", "3")
@@ -182,7 +182,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job7_ClearRowEmptiesTheEntryRowAndTheBatches()
+    Public Sub ClearRowEmptiesTheEntryRowAndTheBatches()
         Dim page As PageSession = PageSession.Ward(1)
         page.PickMedicine("M001")
         page.TypeQuantity("5")
@@ -192,7 +192,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job8_DeleteRowHidesTheRowAndTheTotalsFollow()
+    Public Sub DeleteRowHidesTheRowAndTheTotalsFollow()
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M001", "5")
         page.AddMedicine("M002", "3")
@@ -202,7 +202,7 @@ Public Class EntryRowTests
     End Sub
 
     <Fact>
-    Public Sub Job9_ChangingTheIssueTypeClearsTheIssueAndOpensTheSurgery()
+    Public Sub ChangingTheIssueTypeClearsTheIssueAndOpensTheSurgery()
         Dim page As PageSession = PageSession.Ward(1)
         page.AddMedicine("M001", "5")
         page.Form("Seltype") = "S"

@@ -1,8 +1,8 @@
-''' <summary>Jobs 1, 2 and 15: opening the page from the ward list or the menu, and signing in.</summary>
+''' <summary>Opening the page from the ward list or the menu, and signing in.</summary>
 Public Class OpenPageTests
 
     <Fact>
-    Public Sub Job15_WithoutASessionThePageSendsToSignInAndComesBack()
+    Public Sub WithoutASessionThePageSendsToSignInAndComesBack()
         Dim path As String = String.Format(PageSession.WardPage, "PT000001", "IP000001", "01/12/2026", "D01")
         Dim page As New PageSession(path)
         Assert.StartsWith("/stubs/Login.aspx?ReturnUrl=", page.SentTo)
@@ -11,7 +11,7 @@ Public Class OpenPageTests
     End Sub
 
     <Fact>
-    Public Sub Job1_OpensTheAdmissionFromTheWardList()
+    Public Sub OpensTheAdmissionFromTheWardList()
         Dim page As PageSession = PageSession.Ward(1)
         Assert.Contains("John Mathew", page.Text("Div_Patient_Name"))
         Assert.Contains("Male / 45Y", page.Text("Div_Patient_Name"))
@@ -40,7 +40,7 @@ Public Class OpenPageTests
     End Sub
 
     <Fact>
-    Public Sub Job1_InsuranceCreditAndDiscountLinesShowOnlyForTheAdmissionsThatHaveThem()
+    Public Sub InsuranceCreditAndDiscountLinesShowOnlyForTheAdmissionsThatHaveThem()
         Dim insured As PageSession = PageSession.Ward(2)
         Assert.Matches("id=""ChkInsurance""[^>]*checked", insured.Html)
         Assert.Equal({"Star Health", "Star Health Insurance", "SC1"}, {insured.Form("txtinsch"), insured.Form("TxtCustomer"), insured.Form("hidScCode")})
@@ -58,7 +58,7 @@ Public Class OpenPageTests
     End Sub
 
     <Fact>
-    Public Sub Job1_RightsAndTheCounterFollowTheUserAndTheOutlet()
+    Public Sub RightsAndTheCounterFollowTheUserAndTheOutlet()
         Dim allRights As PageSession = PageSession.Ward(1)
         Assert.False(allRights.IsDisabled("txtIssuedBy"))
         Assert.Equal({"Y", "Y"}, {allRights.Form("hdnCancelRight"), allRights.Form("hidAllowTax")})
@@ -73,7 +73,7 @@ Public Class OpenPageTests
     End Sub
 
     <Fact>
-    Public Sub Job2_FromTheMenuATypedShortPatientNumberLoadsThePatient()
+    Public Sub FromTheMenuATypedShortPatientNumberLoadsThePatient()
         Dim page As New PageSession(PageSession.MenuPage)
         Assert.Contains("$('#RptMedicine_imgAdd').attr('disabled','disabled')", page.Html)
         page.Form("txtPatNo") = "1"
@@ -87,7 +87,7 @@ Public Class OpenPageTests
     End Sub
 
     <Fact>
-    Public Sub Job2_InvalidDischargedAndOtherOutletPatientsAreStoppedOrAsked()
+    Public Sub InvalidDischargedAndOtherOutletPatientsAreStoppedOrAsked()
         Dim page As New PageSession(PageSession.MenuPage)
         page.Form("txtPatNo") = "2"
         page.Post("HdnPatSearch", True)

@@ -1,4 +1,4 @@
-''' <summary>Job 10: saving the issue, its checks and its limits.</summary>
+''' <summary>Saving the issue, its checks and its limits.</summary>
 Public Class SaveTests
 
     Private Shared Function IssueCount() As Long
@@ -6,7 +6,7 @@ Public Class SaveTests
     End Function
 
     <Fact>
-    Public Sub Job10_SaveStoresTheIssueAndTakesItsStockOff()
+    Public Sub SaveStoresTheIssueAndTakesItsStockOff()
         Dim page As PageSession = PageSession.Ward(1)
         Dim i1 As Decimal() = PageSession.Stock("M008", "I1"), i2 As Decimal() = PageSession.Stock("M008", "I2")
         Dim k1 As Decimal() = PageSession.Stock("M009", "K1")
@@ -35,7 +35,7 @@ Public Class SaveTests
     End Sub
 
     <Fact>
-    Public Sub Job10_TheLookupsGiveTheCodesTheSaveReads()
+    Public Sub TheLookupsGiveTheCodesTheSaveReads()
         Dim page As PageSession = PageSession.Ward(1)
         Dim answers As New Dictionary(Of String, String) From {
             {"doc&term=sara", "[{""code"":""D02"",""label"":""Dr. Sara Thomas""}]"},
@@ -51,7 +51,7 @@ Public Class SaveTests
     End Sub
 
     <Fact>
-    Public Sub Job10_EachCheckStopsTheSaveWithItsMessage()
+    Public Sub EachCheckStopsTheSaveWithItsMessage()
         Dim before As Long = IssueCount()
         Dim page As PageSession = PageSession.Ward(1)
         page.Save()
@@ -86,7 +86,7 @@ Public Class SaveTests
     End Sub
 
     <Fact>
-    Public Sub Job10_TheInsuranceCreditLimitAsksOverTheBillAndBlocksWhenReached()
+    Public Sub TheInsuranceCreditLimitAsksOverTheBillAndBlocksWhenReached()
         PageSession.SiteExecute("UPDATE insurance SET credit_limit = 1 WHERE ins_slno = 'INS001'")
         Try
             Dim page As PageSession = PageSession.Ward(2)
@@ -111,7 +111,7 @@ Public Class SaveTests
     End Sub
 
     <Fact>
-    Public Sub Job10_ThePatientsDiscountLimitBoundsTheDiscount()
+    Public Sub ThePatientsDiscountLimitBoundsTheDiscount()
         Dim page As PageSession = PageSession.Ward(5)
         page.AddMedicine("M002", "30", discount:=120)
         page.Form("txtDisAuthority") = "Medical Director" : page.Form("hidDisAuth") = "DA1"
