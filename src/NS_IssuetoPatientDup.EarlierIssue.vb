@@ -12,7 +12,6 @@ Partial Public Class NS_IssuetoPatientDup
     ''' then sets the field states on the client.
     ''' </summary>
     Private Sub FillData(ByVal ReqNo As String, ByVal Imno As String, ByVal Dic As Dictionary(Of String, String))
-        Dim genFun As New GenFunction
         Try
 
             ' Reset before the item loop adds each item's copay, so an earlier load's total is not
@@ -199,8 +198,6 @@ Partial Public Class NS_IssuetoPatientDup
 
             Next
 
-
-            Dim ArrItems As List(Of String) = (From r In dtRef Select MedCode = r("MedCode").ToString).Distinct().ToList()
 
             RptMedicine.DataSource = dtRef
             RptMedicine.DataBind()

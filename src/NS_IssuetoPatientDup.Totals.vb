@@ -85,26 +85,21 @@ Partial Public Class NS_IssuetoPatientDup
 
                     rptAllData = rptData.Items(i).FindControl("RptAllData")
 
-                    With rptAllData
-
-                        For j As Integer = 0 To rptAllData.Items.Count - 1
-                            If Not (String.IsNullOrEmpty(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) AndAlso Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) <> 0 Then
-                                Dim Disc As String = CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value
-                                Dim TAXPER As String = CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value
-                                If gstNetTax = "Y" Then
-                                    Dim sVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value)
-                                    Dim dVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidADisc"), HtmlControls.HtmlInputHidden).Value)
-                                    batchTax = ((sVal - dVal) * Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) / 100
-                                    batchCess = ((sVal - dVal) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value)) / 100
-                                Else
-                                    batchTax = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * (Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) / 100)
-                                    batchCess = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value) / 100
-                                End If
-                                TotTax += Round(batchTax, Convert.ToInt32(decimalCount))
-                                totalCess += Round(batchCess, Convert.ToInt32(decimalCount))
+                    For j As Integer = 0 To rptAllData.Items.Count - 1
+                        If Not (String.IsNullOrEmpty(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) AndAlso Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) <> 0 Then
+                            If gstNetTax = "Y" Then
+                                Dim sVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value)
+                                Dim dVal As Double = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidADisc"), HtmlControls.HtmlInputHidden).Value)
+                                batchTax = ((sVal - dVal) * Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value)) / 100
+                                batchCess = ((sVal - dVal) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value)) / 100
+                            Else
+                                batchTax = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * (Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidATxSlaper"), HtmlControls.HtmlInputHidden).Value) / 100)
+                                batchCess = Convert.ToDouble(CType(rptAllData.Items(j).FindControl("hidAAmount"), HtmlControls.HtmlInputHidden).Value) * Val(CType(rptAllData.Items(j).FindControl("hidACessper"), HtmlControls.HtmlInputHidden).Value) / 100
                             End If
-                        Next
-                    End With
+                            TotTax += Round(batchTax, Convert.ToInt32(decimalCount))
+                            totalCess += Round(batchCess, Convert.ToInt32(decimalCount))
+                        End If
+                    Next
                     If gstExist = "Y" Then
                         TotTax = Truncate(TotTax * 10 ^ Convert.ToDouble(decimalCount)) / 10 ^ Convert.ToDouble(decimalCount)
                         If (TotTax * 10 ^ Convert.ToDouble(decimalCount)) Mod 2 <> 0 Then
