@@ -226,8 +226,9 @@ Partial Public Class NS_IssuetoPatientDup
 
             Dim dtInsuranceDataDetails As DataTable
             dtInsuranceDataDetails = _issuetoPatBll.GetIsuranceDataDetails(strouIpno)
-            ' Nothing means the admission has no insurance data. The Else branch clears the scheme
-            ' fields and unticks insurance.
+            ' Nothing means the admission has no insurance data. The Else branch clears every field
+            ' the If branch fills, which a patient typed before on the menu route would otherwise
+            ' leave behind, and unticks insurance.
             If Not dtInsuranceDataDetails Is Nothing Then
                 txtinsch.Value = dtInsuranceDataDetails.Rows(0).Item("INC_DESC").ToString
                 TxtCustomer.Value = dtInsuranceDataDetails.Rows(0).Item("CUC_NAME").ToString
@@ -284,6 +285,19 @@ Partial Public Class NS_IssuetoPatientDup
             Else
                 txtinsch.Value = String.Empty
                 TxtCustomer.Value = String.Empty
+                lblscheme.InnerText = String.Empty
+                lblcopaybasedon.InnerText = String.Empty
+                hidCuCode.Value = String.Empty
+                hidScCode.Value = String.Empty
+                hidcopaybasedon.Value = String.Empty
+                hidins_slno.Value = String.Empty
+                hidCoparPer.Value = String.Empty
+                hidDisAuth.Value = String.Empty
+                hdnDisCategCode.Value = String.Empty
+                txtDisCateg.Value = String.Empty
+                txtDisAuthority.Value = String.Empty
+                lblCreditLimt.InnerText = String.Empty
+                lblCreditLimtBal.InnerText = String.Empty
                 ChkInsurance.Checked = False
             End If
             ' OrElse keeps Rows(0) from being read when there is no insurance data. The box is
@@ -319,6 +333,9 @@ Partial Public Class NS_IssuetoPatientDup
                         CreditLimtMsg.Visible = False
                         _genFun.RunScript(Me, "$('#CreditLimtMsg').html('');", False)
                     End If
+                Else
+                    ' No credit-limit number means no balance, so an earlier patient's is cleared.
+                    CreditLimtMsg.InnerHtml = ""
                 End If
             Else
                 ChkInsurance.Checked = True

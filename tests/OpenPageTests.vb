@@ -76,6 +76,8 @@ Public Class OpenPageTests
     Public Sub FromTheMenuATypedShortPatientNumberLoadsThePatient()
         Dim page As New PageSession(PageSession.MenuPage)
         Assert.Contains("$('#RptMedicine_imgAdd').attr('disabled','disabled')", page.Html)
+        page.Form("txtPatNo") = "2"
+        page.Post("HdnPatSearch", True)
         page.Form("txtPatNo") = "1"
         page.Post("HdnPatSearch", True)
         Assert.Equal("PT000001", page.Form("txtPatNo"))
@@ -84,6 +86,16 @@ Public Class OpenPageTests
         Assert.Equal("NS-2 West", page.Text("divLbl_NursingStation"))
         Assert.NotEqual("", page.Text("Div_Issue_Number"))
         Assert.Equal("D01", page.Form("HidDocCode"))
+
+        ' Nothing of the insured patient or the discount balance of the patients typed before stays.
+        Assert.Equal({"", "", "", "", ""}, {page.Text("lblscheme"), page.Text("lblCreditLimt"), page.Form("hidScCode"), page.Form("hidins_slno"), page.Form("hidCuCode")})
+        page.PickMedicine("M001")
+        Assert.True(page.IsDisabled(page.Named("txtCoper")))
+        page.Form("txtPatNo") = "5"
+        page.Post("HdnPatSearch", True)
+        page.Form("txtPatNo") = "1"
+        page.Post("HdnPatSearch", True)
+        Assert.Equal("", page.Text("CreditLimtMsg"))
     End Sub
 
     <Fact>
